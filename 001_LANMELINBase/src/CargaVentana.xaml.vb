@@ -65,7 +65,7 @@ Public Class CargaVentana
         Catch ex As Exception
             ' Only a failure to start the thread lands here. Errors inside the methods are
             ' reported through EnError.
-            ex.ProcesarExcepcion("CargaVentana.Ejecutar", False, Nothing, False)
+            ProcesarExcepcion(ex, "CargaVentana.Ejecutar", False, Nothing, False)
         End Try
 
     End Sub

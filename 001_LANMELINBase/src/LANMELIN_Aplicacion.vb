@@ -100,6 +100,7 @@ Public Class rtAppParameter
 
     Public Shared TablaBase As New TablaBase("rtAppParameter", True)
 
+    Public Property ParameterID As Long Implements iAppObject.ID
     Public Property ParameterKey As String
     Public Property Value As String
     Public Property ParameterTypeID As ParameterType
@@ -116,7 +117,7 @@ Public Class rtAppParameter
         CargarObjetoRegistro(drRegistro)
     End Sub
 
-    Sub CargarObjetoRegistro(ByVal drRegistro As DataRow)
+    Sub CargarObjetoRegistro(ByVal drRegistro As DataRow) Implements iAppObject.CargarObjetoRegistro
         Try
             With drRegistro
                 ParameterKey = .Item("ParameterKey").ToString

@@ -3,6 +3,8 @@ Option Explicit On
 
 
 
+Namespace My
+
 <Global.System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Editors.SettingsDesigner.SettingsSingleFileGenerator", "14.0.0.0"),  _
  Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)>  _
 Partial Friend NotInheritable Class MySettings
@@ -16,3 +18,5 @@ Partial Friend NotInheritable Class MySettings
         End Get
     End Property
 End Class
+
+End Namespace

@@ -98,7 +98,9 @@ Public Class bdMigracion
             ' With False, the declaration carries standalone="no".
             xw.WriteStartDocument(False)
             xw.WriteComment("Archivo auto generado")
-            xw.WriteComment("LANMELIN.Base v" & My.Application.Info.Version.ToString)
+            ' The version is read as Application.Info reads it: a host has no WPF Application of this
+            ' library.
+            xw.WriteComment("LANMELIN.Base v" & New Microsoft.VisualBasic.ApplicationServices.AssemblyInfo(System.Reflection.Assembly.GetExecutingAssembly()).Version.ToString)
             xw.WriteStartElement("Migracion")
             For Each d As bdTabla In Tablas
                 xw.WriteStartElement("Tabla")
@@ -150,8 +152,37 @@ Public Class bdMigracion
     End Sub
 #End Region
 #Region "Métodos Privados"
+    ''' <summary>
+    ''' Reads back what Guardar writes: tables with their columns and indexes, then the queries.
+    ''' </summary>
     Private Sub CargarArchivo(sArchivo As String)
-
+        Dim xdMigracion As New XmlDocument
+        xdMigracion.Load(sArchivo)
+        For Each xeTabla As XmlElement In xdMigracion.DocumentElement.SelectNodes("Tabla")
+            Dim d As New bdTabla With {.Nombre = xeTabla.GetAttribute("Nombre")}
+            For Each xeColumna As XmlElement In xeTabla.SelectNodes("Columna")
+                d.Columnas.Add(New bdColumna With {.Nombre = xeColumna.GetAttribute("Nombre"),
+                                                   .Tipo = xeColumna.GetAttribute("Tipo"),
+                                                   .EsAutoNumerico = xeColumna.GetAttribute("EsAutoNumerico"),
+                                                   .Tamaño = xeColumna.GetAttribute("Tamaño"),
+                                                   .ValorPrederminado = xeColumna.GetAttribute("ValorPredeterminado"),
+                                                   .Descripcion = xeColumna.InnerText})
+            Next
+            For Each xeIndice As XmlElement In xeTabla.SelectNodes("Indice")
+                Dim i As New bdIndice With {.Nombre = xeIndice.GetAttribute("Nombre"),
+                                            .ClavePrimaria = xeIndice.GetAttribute("ClavePrimaria")}
+                For Each xeColumnaIndice As XmlElement In xeIndice.SelectNodes("ColumnaIndice")
+                    i.Columnas.Add(xeColumnaIndice.GetAttribute("Nombre"))
+                Next
+                d.Indices.Add(i)
+            Next
+            Tablas.Add(d)
+        Next
+        For Each xeConsulta As XmlElement In xdMigracion.DocumentElement.SelectNodes("Consulta")
+            Consultas.Add(New bdConsulta With {.Nombre = xeConsulta.GetAttribute("Nombre"),
+                                               .IsStored = xeConsulta.GetAttribute("Alamcenado"),
+                                               .Comando = xeConsulta.InnerText})
+        Next
     End Sub
 #End Region
 End Class

@@ -25,6 +25,11 @@ Public Class bdTabla
     ''' already be in the table.
     ''' </summary>
     Public Sub Procesar()
+        ' The table is opened from an ADOX catalog on the current connection, as
+        ' ConexionBaseDatos opens its schema catalog.
+        Dim oCatalogo As Object = CreateObject("ADOX.Catalog")
+        oCatalogo.ActiveConnection = BaseDatos.ConexionActual.CadenaConexion
+        TablaADOX = oCatalogo.Tables(Nombre)
         ProcesarColumnas()
         ProcesarIndices()
     End Sub
@@ -34,7 +39,7 @@ Public Class bdTabla
             If BaseDatos.ConexionActual.ColumnaTablaExiste(Nombre, oColumna.Nombre) Then
                 ' An existing column only gets its description and default refreshed; its type,
                 ' size and auto-increment setting stay as they are.
-                Dim OldCampo As Object = TablaADOX.Columns.Item(Nombre)
+                Dim OldCampo As Object = TablaADOX.Columns.Item(oColumna.Nombre)
                 OldCampo.Properties("Description").Value = oColumna.Descripcion
                 ' The default is always written as text, whatever the column type.
                 OldCampo.Properties("Default").Value = CStr(oColumna.ValorPrederminado)

@@ -62,7 +62,8 @@ Public Class lanmelinProcesadorDatos
                 If oTablaBD.CrearVista(sFiltro, "Registro").Tabla.Rows.Count > 0 Then
                     oTablaBD.Actualizar(New String() {}, New String() {}, "Or")
                 Else
-                    oTablaBD.Agregar()
+                    ' The new record takes the first row's values, as the filters above do.
+                    oTablaBD.Agregar((From oColumna As DataColumn In oTabla.Columns Select GeneradorSQL.InSentencia(oColumna.ColumnName, oTabla.Rows(0).Item(oColumna).ToString, "'")).ToArray)
                 End If
             Next
         Catch ex As Exception

@@ -25,7 +25,7 @@ Public Class rtAppFunction
 
     Public Shared TablaBase As New TablaBase("rtAppFunction", True)
 
-    Public Property FunctionID As Long
+    Public Property FunctionID As Long Implements iAppObject.ID
     Public Property EventFunctionID As Integer
     Public Property ExecutionOrder As Long
     Public Property Description As String
@@ -120,7 +120,7 @@ Public Class rtAppFunction
         Me.Estado = EstadoEjecucion.EnEspera
     End Sub
 
-    Public Sub CargarObjetoRegistro(ByVal drRegistro As DataRow)
+    Public Sub CargarObjetoRegistro(ByVal drRegistro As DataRow) Implements iAppObject.CargarObjetoRegistro
         Try
             With drRegistro
 
@@ -213,6 +213,10 @@ Public Class rtAppFunction
                 ' Comando.
                 Case 1
                     ConexionActual.Comando(Command, Registros, System.Data.CommandType.StoredProcedure).ExecuteNonQuery()
+                Case CommandType.SQL
+                    ' The row's values go to the text as @1...@n, in the same order; the scalar
+                    ' result becomes the return value.
+                    EjecutarFuncion = ConexionActual.Comando(Command, Registros, System.Data.CommandType.Text).ExecuteScalar()
                 Case CommandType.LanmelinMethod
                     Dim Comando As String = NucleoDatos.ProcesarCadena(Command, drRegistro, "AccesoFacil")
                     Dim Fun As New NucleoDatos.Funcion(Comando)
@@ -224,7 +228,7 @@ Public Class rtAppFunction
                     Dim Fun As New NucleoDatos.Funcion(Comando)
 
                     Dim lanmelin As New Base.NucleoLANMELIN.FuncionesLANMELIN
-                    ' Only this branch sets a return value. All other paths return Nothing.
+                    ' This branch and the SQL one set a return value. All other paths return Nothing.
                     EjecutarFuncion = CallByName(lanmelin, Fun.Nombre, CallType.Method, Fun.ObtenerArgumentos())
                 Case Else
                     ' Any type not handled above ends here. The Catch turns it into ConError.
@@ -352,7 +356,7 @@ Public Class rtAppFunction
     Private Sub GuardarDiseño()
         Try
 
-            Dim Filtros As String() = {NucleoBaseDatos.InCondicion("FunctionID", FunctionID, "", "=")}
+            Dim Filtros As String() = {GeneradorSQL.InCondicion("FunctionID", FunctionID, "", "=")}
             Dim Sentencia As String() = {Aplicacion.SentenciaAplicacion(),
                   InSentencia("EventFunctionID", d_EventFunctionID, ""),
                   InSentencia("ExecutionOrder", d_ExecutionOrder, ""),

@@ -10,12 +10,12 @@ Partial Public Class vnaCredenciales
     ''' <summary>
     ''' Indica si se cierra la ventana de manera normal o cancelada
     ''' </summary>
-    ReadOnly Property Cancealdo As Boolean
+    ReadOnly Property Cancealdo As Boolean = True
 
     ''' <summary>
     ''' Credenciales a ingresar
     ''' </summary>
-    Private _Credenciales As rtCredenciales
+    Private _Credenciales As New rtCredenciales
     Property Credenciales As rtCredenciales
         Get
             Return _Credenciales
@@ -53,7 +53,21 @@ Partial Public Class vnaCredenciales
     End Sub
 
     Private Sub btnAceptar_Click(sender As Object, e As RoutedEventArgs) Handles btnAceptar.Click
+        With _Credenciales
+            .Usuario = txtUsuario.Text
+            .Contrasena = pbContrasena.Password
+            .Guardar = chkGuardar.IsChecked
+            .Mostrar = chkMostrar.IsChecked
+        End With
+        _Cancealdo = False
+        Close()
+    End Sub
 
+    ''' <summary>
+    ''' Any other way out leaves Cancealdo True.
+    ''' </summary>
+    Private Sub btnCancelar_Click() Handles btnCancelar.Click, ucTitulo.CerrarClick
+        Close()
     End Sub
 
 End Class

@@ -1095,7 +1095,7 @@ Public Class xeDocDocument
       Empresa = New xeOrgBusinessEntity(BusinessEntityID)
       Modulo = New xeEngModule(_ModuleID)
       'Cargar partidad
-      Dim xtPartidas As NucleoBaseDatos.TablaBase = NucleoBaseDatos.TablaBase.Cargar("docDocumentItem")
+      Dim xtPartidas As NucleoBaseDatos.TablaBase = NucleoBaseDatos.TablaBase.s("docDocumentItem")
       ' The filter is FiltroBase, which the DocumentID setter builds as a DocumentID = condition.
       ' With a single filter, the "OR" join has no effect.
       For Each sPartidaID As String In xtPartidas.ListaColumna(New String() {FiltroBase}, "DocumentItemID", "OR")
@@ -1253,7 +1253,7 @@ Public Class xeDocDocument
     ' equals DocumentTypeID.
     Try
       'Obtener tabla
-      Dim xtDocuments As NucleoBaseDatos.TablaBase = NucleoBaseDatos.TablaBase.Cargar("vwcboDocumentType")
+      Dim xtDocuments As NucleoBaseDatos.TablaBase = NucleoBaseDatos.TablaBase.s("vwcboDocumentType")
       'Regresar valor
       Return xtDocuments.Buscar(New String() {NucleoBaseDatos.GeneradorSQL.InCondicion("ID", CStr(DocumentTypeID), "", "=")}, "Value", "OR")
     Catch ex As Exception
@@ -1389,7 +1389,7 @@ Public Class xeDocDocument
   Public Shared Function FolioDocumento(ByVal lDocumentTypeID As Long, Optional ByVal lDocRecipientID As Long = 0, Optional ByVal lModuleID As Long = 0) As String
     Try
       'Buscar el último documento generado
-      Dim xtDocumentos As NucleoBaseDatos.TablaBase = NucleoBaseDatos.TablaBase.Cargar("docDocument")
+      Dim xtDocumentos As NucleoBaseDatos.TablaBase = NucleoBaseDatos.TablaBase.s("docDocument")
       Dim sFiltros As New List(Of String)
       sFiltros.Add(NucleoBaseDatos.GeneradorSQL.InCondicion("DocumentTypeID", CStr(lDocumentTypeID), "", "="))
       ' Deleted documents and documents without a folio are left out of the numbering.

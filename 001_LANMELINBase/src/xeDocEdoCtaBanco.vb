@@ -226,8 +226,8 @@ Partial Public Class xeDocEdoCtaBanco
     ''' </summary>
     Public Shared Sub Conciliar()
         Try
-            Dim tbDocEdoCta As NucleoBaseDatos.TablaBase = NucleoBaseDatos.TablaBase.Crear("docEdoCtaBanco")
-            Dim tbDocFinancialOperation As NucleoBaseDatos.TablaBase = NucleoBaseDatos.TablaBase.Crear("docFinancialOperation")
+            Dim tbDocEdoCta As NucleoBaseDatos.TablaBase = NucleoBaseDatos.TablaBase.s("docEdoCtaBanco")
+            Dim tbDocFinancialOperation As NucleoBaseDatos.TablaBase = NucleoBaseDatos.TablaBase.s("docFinancialOperation")
 
             ' Open entries have DeletedOn null and FinancialOperationID 0. A linked entry
             ' fails the second condition, so it is not picked up again.

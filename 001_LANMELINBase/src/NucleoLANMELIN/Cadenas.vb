@@ -205,7 +205,7 @@ Namespace NucleoLANMELIN
                 If IsDBNull(oValor) Then Return #12:00:00 AM#
                 If IsNothing(oValor) Then Return Now
 
-                If oValor = "" Then Return Now
+                If oValor.ToString = "" Then Return Now
                 If Not IsDate(oValor) Then Return Now
 
                 Return CDate(oValor)
@@ -358,8 +358,13 @@ Namespace NucleoLANMELIN
                         Dim archivoXML As New Xml.XmlDocument
                         archivoXML.Load(sArchivo)
                         Dim NodoPadre As Xml.XmlElement = archivoXML.GetElementsByTagName(sNodoPadre)(0)
+                        ' One copy of the template per child node, filled with its own attributes.
                         For Each NodoHijo As Xml.XmlElement In NodoPadre.GetElementsByTagName(sNodo)
                             Dim NodoPlantilla As String = sPlantilla
+                            For Each Atributo As Xml.XmlAttribute In NodoHijo.Attributes
+                                NodoPlantilla = NodoPlantilla.Replace("[" & sNodo & "." & Atributo.Name & "]", Atributo.Value)
+                            Next
+                            ReemplazarXMLDetalle &= vbCrLf & NodoPlantilla
                         Next
                         Dim Elementos As New List(Of String)
                         Dim document As New Xml.XmlTextReader(sArchivo)
@@ -373,7 +378,9 @@ Namespace NucleoLANMELIN
                         Dim XmlAtributos As New Xml.XmlDocument
                         XmlAtributos.Load(sArchivo)
                         For Each Elemento As String In Elementos
+                            ' Tags left over take the first element of their name, as in ReemplazarXML.
                             For Each Atributos As Xml.XmlAttribute In XmlAtributos.GetElementsByTagName(Elemento)(0).Attributes
+                                ReemplazarXMLDetalle = ReemplazarXMLDetalle.Replace("[" & Elemento & "." & Atributos.Name & "]", Atributos.Value)
                             Next
                         Next
                     End If

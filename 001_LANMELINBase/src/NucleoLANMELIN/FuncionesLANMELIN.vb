@@ -221,6 +221,7 @@ Namespace NucleoLANMELIN
 
         Public Function RecargarDatos(lDataID As String) As String
             Try
+                rtApplication.Aplicacion.TablaDatosID(Val(lDataID)).ObtenerTabla(True)
 
             Catch ex As Exception
                 Return ProcesarExcepcion(ex, "FuncionesLANMELIN.RecargarDatos", False, Nothing, False)
@@ -785,9 +786,9 @@ Namespace NucleoLANMELIN
                     Case 0
                         If dec = 1 Then sConv.Append("diez ")
                     Case 1
-                        ' In the thousands group a lone units 1 adds no word, so 1000 reads "mil"
-                        ' rather than "un mil".
-                        If iIndice = 1 Then
+                        ' A thousands group of just 1 adds no word, so 1000 reads "mil" rather
+                        ' than "un mil", while 11000, 21000 and 101000 keep theirs.
+                        If iIndice = 1 AndAlso Val(uni & dec) = 0 Then
                         Else
                             If Val(dec) = 1 Then
                                 sConv.Append("once ")
