@@ -249,6 +249,27 @@ Public Class CaptureWindow
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Name and version are read as Application.Info reads them, since inside the host there is
+    ''' no WPF Application of this add-in.
+    ''' </summary>
+    Private Sub MenuOpcionAcerca_Click() Handles MenuOpcionAcerca.Click
+        Try
+            Dim Info As New Microsoft.VisualBasic.ApplicationServices.AssemblyInfo(System.Reflection.Assembly.GetExecutingAssembly())
+            MsgBox(Info.Title & " v" & Info.Version.ToString, MsgBoxStyle.Information, MenuOpcionAcerca.Header)
+        Catch ex As Exception
+            ProcesarExcepcion(ex, "vnaCaptura.MenuOpcionAcerca_Click", True, Nothing, False)
+        End Try
+    End Sub
+
+    Private Sub SubMenuOpcionConexiones_Click() Handles SubMenuOpcionConexiones.Click
+        Try
+            Matrices.Mostrar(rtAppDataSource.TablaOrigenesDatos().DefaultView)
+        Catch ex As Exception
+            ProcesarExcepcion(ex, "vnaCaptura.SubMenuOpcionConexiones_Click", True, Nothing, False)
+        End Try
+    End Sub
+
 #End Region
 
 #Region "Event: Barra progreso"

@@ -20,7 +20,7 @@ Public Class vnaEstadoFunciones
                 ' not missed.
                 AddHandler Fcn.EstadoCambio, AddressOf Me.Fcn_EstadoCambio
             Next
-            Dim th As New Threading.Thread(AddressOf EjecutarFunciones)
+            Dim th As New Thread(AddressOf EjecutarFunciones)
             th.IsBackground = True
             ' The apartment state can only be set before Start. As a background thread, it does
             ' not keep the process alive after the windows close.
@@ -47,6 +47,7 @@ Public Class vnaEstadoFunciones
             MsgBox("Fcn_EstadoCambio: " & ex.Message)
         End Try
     End Sub
+    Private Delegate Sub VoidCallback()
     Private Sub ActualizarItems()
         Try
             ' Invoke moves the refresh onto the UI thread and blocks the worker until it finishes.
