@@ -1,12 +1,9 @@
 ''' <summary>
-''' Command types of rtAppFunction; the numbers are those of rtAppFunction.CommandType and its
-''' TablaTipos.
+''' Command types of rtAppFunction; the number is that of rtAppFunction.CommandType.SQL and of
+''' its TablaTipos.
 ''' </summary>
 Public Enum EnumTipoComando
-    ProcedimientoAlmacenado = 1
     SentenciaSql = 2
-    MetodoLANMELIN = 3
-    FuncionLANMELIN = 4
 End Enum
 
 ''' <summary>
@@ -15,17 +12,12 @@ End Enum
 Public Enum EnumTipoDeControl
     Texto = 1
     TiposEspecificos = 2
-    Fecha = 3
-    Logico = 4
 End Enum
 
 ''' <summary>
-''' Run states of a function; the numbers are those of rtAppFunction.EstadoEjecucion.
+''' Run states of a function; the number is that of rtAppFunction.EstadoEjecucion.ConError.
 ''' </summary>
 Public Enum EnumEstadoEvento
-    EnEspera = 0
-    EnEjecucion = 1
-    Correcto = 2
     ConError = 3
 End Enum
 
@@ -34,9 +26,6 @@ End Enum
 ''' </summary>
 Public Enum EnumEventoFuncion
     FuncionDeGuardado = 1
-    FuncionDeCancelacion = 2
-    FuncionDeInicio = 3
-    FuncionDeFinalizacion = 4
     FuncionDeValidacion = 5
 End Enum
 

@@ -49,10 +49,6 @@ Public Class rtAppControl
         d_Width = 100
     End Sub
 
-    Public Sub New(AppAplicacion As rtApplication)
-        MyBase.New(AppAplicacion)
-    End Sub
-
     Public Sub New(AppAplicacion As rtApplication, drRegistro As DataRow)
         MyBase.New(AppAplicacion)
         CargarObjetoRegistro(drRegistro)

@@ -33,7 +33,7 @@ Public Class PruebasFunciones
     Public Sub FuncionSeLlamaPorSuNombreConLosValoresDeLaFila()
         Dim oFuncion As New rtAppFunction(Nothing, FilaFuncion("4", "ImporteLetras([AccesoFacil:Importe])"))
         Assert.Equal("VEINTIUN MIL PESOS 00/100 M.N", oFuncion.EjecutarFuncion(Fila("Importe", "21000")))
-        Assert.Equal(("Ejecución Correcta", CInt(EnumEstadoEvento.Correcto), "Valid"), (oFuncion.Resultado, oFuncion.Estado, oFuncion.IconoEstado))
+        Assert.Equal(("Ejecución Correcta", CInt(rtAppFunction.EstadoEjecucion.Correcto), "Valid"), (oFuncion.Resultado, oFuncion.Estado, oFuncion.IconoEstado))
     End Sub
 
     <Fact>
@@ -118,9 +118,7 @@ Public Class PruebasFunciones
         Assert.Equal(CInt(rtAppFunction.EventFunction.OnAccept), CInt(EnumEventoFuncion.FuncionDeGuardado))
         Assert.Equal(CInt(rtAppFunction.EventFunction.OnValidate), CInt(EnumEventoFuncion.FuncionDeValidacion))
         Assert.Contains(CInt(EnumEventoFuncion.FuncionDeValidacion).ToString, Claves(rtAppFunction.TablaEventos(), "ID"))
-        For Each sEstado As String In [Enum].GetNames(GetType(EnumEstadoEvento))
-            Assert.Equal(CInt([Enum].Parse(GetType(EnumEstadoEvento), sEstado)), CInt([Enum].Parse(GetType(rtAppFunction.EstadoEjecucion), sEstado)))
-        Next
+        Assert.Equal(CInt(rtAppFunction.EstadoEjecucion.ConError), CInt(EnumEstadoEvento.ConError))
         Assert.Contains(CInt(EnumTipoDatoFuente.VisualizacionDeDatos).ToString, Claves(rtAppData.TablaTipos(), "ID"))
         Assert.Equal(CInt(rtAppParameter.ParameterType.Parametro), CInt(EnumTipoParametro.ParametroDeEnteros))
         Dim aClaves As String() = Claves(rtAppParameter.TablaTiposAccesoFacil(), "Clave")
