@@ -158,7 +158,7 @@ Public Class CargaVentana
             Return btnPositivo.Text
         End Get
         Set(ByVal value As String)
-            btnPositivo.Text = value
+            Dispatcher.Invoke(Sub() btnPositivo.Text = value)
         End Set
     End Property
 

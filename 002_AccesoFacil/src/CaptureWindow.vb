@@ -436,7 +436,16 @@ Public Class CaptureWindow
                             Case 2
                                 ' The combo binds its selected value to the caption's "ID"
                                 ' column, not to the caption column.
-                                GridDetalle.Columns.Add(New DataGridComboBoxColumn() With {.SelectedValueBinding = New Binding() With {.Path = New PropertyPath("Ctl:" & Ctrl.ControlCaption & "ID", .Mode = BindingMode.TwoWay)}, .Width = Ctrl.Width, .Header = Ctrl.ControlCaption})
+                                Dim dgcLista As New DataGridComboBoxColumn() With {.SelectedValueBinding = New Binding() With {.Path = New PropertyPath("Ctl:" & Ctrl.ControlCaption & "ID", .Mode = BindingMode.TwoWay)}, .Width = Ctrl.Width, .Header = Ctrl.ControlCaption}
+                                ' The items are the control's data rows, shown and valued as
+                                ' ucControl shows its own list.
+                                Dim TablaDatos As rtAppData = Aplicacion.TablaDatosID(Ctrl.DataID)
+                                If Not IsNothing(TablaDatos) Then
+                                    dgcLista.ItemsSource = TablaDatos.ObtenerTabla(False).DefaultView
+                                    dgcLista.DisplayMemberPath = TablaDatos.DisplayMember
+                                    dgcLista.SelectedValuePath = TablaDatos.ValueMember
+                                End If
+                                GridDetalle.Columns.Add(dgcLista)
                             Case 3
                                 GridDetalle.Columns.Add(New DataGridTextColumn() With {.Binding = New Binding() With {.Path = New PropertyPath("Ctl:" & Ctrl.ControlCaption, .Mode = BindingMode.TwoWay)}, .Width = Ctrl.Width, .Header = Ctrl.ControlCaption})
                             Case 4

@@ -82,6 +82,11 @@ Public Class vnaDatos
                 .DisplayMemberPath = "Nombre"
                 .SelectedValuePath = "ID"
             End With
+            With Me.dgcOrigen
+                .ItemsSource = rtAppDataSource.TablaOrigenesDatos.DefaultView
+                .DisplayMemberPath = "DataSource"
+                .SelectedValuePath = "DataSourceID"
+            End With
         Catch ex As Exception
             Excepciones.ProcesarExcepcion(ex, "vnaDatos.CargarCombos", False, Nothing, False)
         End Try
