@@ -49,7 +49,9 @@ Public Class bdTabla
                     .Name = oColumna.Nombre
                     .Type = oColumna.Tipo
                     .DefinedSize = oColumna.Tamaño
-
+                    ' The provider properties below exist only once the column belongs to the
+                    ' table's catalog.
+                    .ParentCatalog = TablaADOX.ParentCatalog
                     .Properties("AutoIncrement").Value = oColumna.EsAutoNumerico
                     .Properties("Description").Value = oColumna.Descripcion
                     .Properties("Default").Value = CStr(oColumna.ValorPrederminado)

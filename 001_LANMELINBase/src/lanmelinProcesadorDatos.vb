@@ -39,13 +39,14 @@ Public Class lanmelinProcesadorDatos
         Try
             Dim lContador As Long = 0
             For Each oTabla As DataTable In ConjuntoDatos.Tables
+                If oTabla Is TablaValidaciones() Then Continue For
                 Dim oTablaBD As TablaBase = TablaBase.s(oTabla.TableName)
                 For Each oColumna As DataColumn In oTabla.Columns
                     oTablaBD.AgregarColumna(oColumna.ColumnName)
                 Next
 
                 ' Picks the validation rows whose "tabla" value equals this table's name.
-                Dim oValidaciones As DataRow() = TablaValidaciones.Select("tabla=""" & oTabla.TableName & """")
+                Dim oValidaciones As DataRow() = TablaValidaciones.Select("tabla='" & oTabla.TableName & "'")
                 ' With no validation rows this is a zero-length array, so the view gets no filter.
                 Dim sFiltro(oValidaciones.Length - 1) As String
                 Dim lIndice As Long = 0
@@ -58,12 +59,13 @@ Public Class lanmelinProcesadorDatos
                 Next
 
                 ' A row matching the filters means the record already exists and is updated;
-                ' otherwise it is added.
-                If oTablaBD.CrearVista(sFiltro, "Registro").Tabla.Rows.Count > 0 Then
-                    oTablaBD.Actualizar(New String() {}, New String() {}, "Or")
+                ' otherwise it is added. Either way it takes the first row's values, as the
+                ' filters above do.
+                Dim sSentencias As String() = (From oColumna As DataColumn In oTabla.Columns Select GeneradorSQL.InSentencia(oColumna.ColumnName, oTabla.Rows(0).Item(oColumna).ToString, "'")).ToArray
+                If oTablaBD.CrearVista(sFiltro, "And").Tabla.Rows.Count > 0 Then
+                    oTablaBD.Actualizar(sSentencias, sFiltro, "And")
                 Else
-                    ' The new record takes the first row's values, as the filters above do.
-                    oTablaBD.Agregar((From oColumna As DataColumn In oTabla.Columns Select GeneradorSQL.InSentencia(oColumna.ColumnName, oTabla.Rows(0).Item(oColumna).ToString, "'")).ToArray)
+                    oTablaBD.Agregar(sSentencias)
                 End If
             Next
         Catch ex As Exception

@@ -131,6 +131,7 @@ Public Class rtAppDataSource
                 .SetAttribute("User", User)
                 .SetAttribute("Password", Password)
             End With
+            xmdDocuentoXML.AppendChild(xmlElemento)
         Catch ex As Exception
             NucleoLANMELIN.Excepciones.ProcesarExcepcion(ex, "rtAppDataSource.AgregarElementoXML", False, Nothing, False)
         End Try

@@ -1163,10 +1163,9 @@ Public Class xeDocDocument
       'Verificar que se copie las partidas
       If bCopiarPartidas Then
         For Each xdiPartida As xeDocDocumentItem In Partidas
-          ' Each item copy is given the source's ID, and AgregarPartida then replaces it with the
-          ' copy's DocumentID, which is 0 until the copy is saved. False keeps anything from being
-          ' written.
-          xdDocumentoCopia.AgregarPartida(xdiPartida.Copiar(_DocumentID), False)
+          ' Each item copy is attached to the copy itself, whose DocumentID is 0 until it is
+          ' saved; nothing is written and the source's items stay as they are.
+          xdiPartida.Copiar(xdDocumentoCopia)
         Next
       End If
       'Regresar el documento copiado

@@ -921,8 +921,18 @@ Public Class xeDocDocumentItem
     ''' </summary>
     Public Function Copiar(lDocumentID As Long) As xeDocDocumentItem
         Try
+            Return Copiar(xeDocDocument.DocumentoID(lDocumentID))
+        Catch ex As Exception
+            Return ProcesarExcepcion(ex, "xeDocDocumentItem.Copiar")
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Returns a new, unsaved copy of this line attached to the given document.
+    ''' </summary>
+    Public Function Copiar(oDocument As xeDocDocument) As xeDocDocumentItem
+        Try
             Dim oDocumentItem As New xeDocDocumentItem
-            Dim oDocument As xeDocDocument = xeDocDocument.DocumentoID(lDocumentID)
             ' The clone must come first. Every assignment below overrides a value copied from this
             ' line.
             Clonar(oDocumentItem)

@@ -270,9 +270,9 @@ Partial Public Class xeDocEdoCtaBanco
 
             For Each oEdoCta As xeDocEdoCtaBanco In lEdoCtaBanco
 
-                If lCuentasDuplicadas.Contains(oEdoCta.FinancialEntityID & Format(oEdoCta.DateAffectation, "yyMMdd") & oEdoCta.Credit - oEdoCta.Debit) Then
+                If lCuentasDuplicadas.Contains(oEdoCta.FinancialEntityID & Format(CDate(oEdoCta.DateAffectation), "yyMMdd") & oEdoCta.Credit - oEdoCta.Debit) Then
 
-                    lCuentasDuplicadas.Add(oEdoCta.FinancialEntityID & Format(oEdoCta.DateAffectation, "yyMMdd") & oEdoCta.Credit - oEdoCta.Debit)
+                    lCuentasDuplicadas.Add(oEdoCta.FinancialEntityID & Format(CDate(oEdoCta.DateAffectation), "yyMMdd") & oEdoCta.Credit - oEdoCta.Debit)
 
                 End If
 
@@ -295,7 +295,7 @@ Partial Public Class xeDocEdoCtaBanco
                     ' Credit 1234.57 with Debit 0, and a statement Debit of 500 needs an
                     ' amount of -500.00.
                     If oEdoCta.FinancialEntityID = oFinancialOperation.FinancialEntityID AndAlso _
-                        Format(oEdoCta.DateAffectation, "yyMMdd") = Format(IIf(IsNothing(oFinancialOperation.DateAffectation), oFinancialOperation.DateOperation, oFinancialOperation.DateAffectation), "yyMMdd") AndAlso _
+                        Format(CDate(oEdoCta.DateAffectation), "yyMMdd") = Format(CDate(IIf(IsNothing(oFinancialOperation.DateAffectation), oFinancialOperation.DateOperation, oFinancialOperation.DateAffectation)), "yyMMdd") AndAlso _
                         oEdoCta.Credit - oEdoCta.Debit = CDbl(Format(oFinancialOperation.FinancialEntityAmount, "0.00")) Then
 
                         oFinancialOperationEncontrado = oFinancialOperation

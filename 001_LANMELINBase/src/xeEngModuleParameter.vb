@@ -116,7 +116,7 @@ Public Class xeEngModuleParameter
                 NucleoBaseDatos.GeneradorSQL.InCondicion("ModuleID", lModuleID, "", "="),
                 NucleoBaseDatos.GeneradorSQL.InCondicion("ParameterKey", sParameterKey, "'", "=")
             }
-            Return TablaBase.CrearVista(Condicion, "Or").Tabla.Rows.Count > 0
+            Return TablaBase.CrearVista(Condicion, "And").Tabla.Rows.Count > 0
         Catch ex As Exception
             Return NucleoLANMELIN.Excepciones.ProcesarExcepcion(ex, "xeEngModuleParameter.Existe", False, Nothing, False)
         Finally
@@ -189,7 +189,7 @@ Public Class xeEngModuleParameter
                                    sParameterCaption As String, sValue As String)
         Try
             Dim p As xeEngModuleParameter
-            If Existe(lModuleID, sParameterKey) Then
+            If Not Existe(lModuleID, sParameterKey) Then
                 p = New xeEngModuleParameter
                 With p
                     .ModuleID = lModuleID
@@ -199,7 +199,7 @@ Public Class xeEngModuleParameter
                     .Value = sValue
                 End With
             Else
-                p = ParametroModulo(lModuleID, "PrimaryKey")
+                p = ParametroModulo(lModuleID, sParameterKey)
                 With p
                     .ModuleID = lModuleID
                     .Section = sSection

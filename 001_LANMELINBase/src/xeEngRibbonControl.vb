@@ -198,6 +198,7 @@ Public Class xeEngRibbonControl
             myElement.SetAttribute("Shortcut", Shortcut)
             myElement.SetAttribute("ResID", ResID)
             myElement.SetAttribute("ResIDDescription", ResIDDescription)
+            xmdDocuentoXML.AppendChild(myElement)
         Catch oe As Exception
             LANMELIN.Base.NucleoLANMELIN.Excepciones.ProcesarExcepcion(oe, "xeEngRibbonControl.AgregarElementoXML", False, Nothing, False)
         End Try

@@ -105,7 +105,7 @@ Public Class xeEngTaxItem
     ''' <summary>
     ''' Factor is the percentage expressed as a fraction.
     ''' </summary>
-    Public Function Factor() As Long
+    Public Function Factor() As Double
         Try
             ' Comparing the text with 0 converts it to a number first. Text that is not numeric
             ' throws, and the result then comes from ProcesarExcepcion.

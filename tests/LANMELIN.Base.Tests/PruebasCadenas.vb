@@ -181,6 +181,33 @@ Public Class PruebasCadenas
     End Sub
 
     <Fact>
+    Public Sub ContrasenaSeEncriptaYSeRecupera()
+        Dim sCifrada As String = Cadenas.Encriptar("Clave ñ 123")
+        Assert.NotEqual("Clave ñ 123", sCifrada)
+        Assert.Equal("Clave ñ 123", Cadenas.Desencriptar(sCifrada))
+        Assert.Throws(Of rtExcepcion)(Function() Cadenas.Desencriptar("no es base64"))
+    End Sub
+
+    <Fact>
+    Public Sub CarpetasDelAnfitrionSiguenAProgramFiles()
+        Dim sAnterior As String = Environment.GetEnvironmentVariable("ProgramFiles")
+        Dim sProgramas As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Try
+            Environment.SetEnvironmentVariable("ProgramFiles", sProgramas)
+            Dim sInstalacion As String = XEngine.CarpetaInstalacion()
+            Assert.StartsWith(sProgramas & Path.DirectorySeparatorChar, sInstalacion)
+            Dim sSubcarpeta As String = sInstalacion.Substring(sProgramas.Length + 1)
+            Assert.Equal("C:\" & sSubcarpeta, XEngine.CarpetaDatos())
+            Directory.CreateDirectory(Path.Combine(sProgramas & " (x86)", sSubcarpeta))
+            Assert.Equal(Path.Combine(sProgramas & " (x86)", sSubcarpeta), XEngine.CarpetaInstalacion())
+            Assert.Equal(Path.Combine(sProgramas & " (x86)", sSubcarpeta, "Icons"), XEngine.CarpetaIconos())
+        Finally
+            Environment.SetEnvironmentVariable("ProgramFiles", sAnterior)
+            If Directory.Exists(sProgramas & " (x86)") Then Directory.Delete(sProgramas & " (x86)", True)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub DatosDeLaPartidaVanYVuelvenDeSuTexto()
         Dim oDatos As New rtDocumentItemData("Folio=15;Serie=A;basura;X=1=2")
         Assert.Equal({"Folio", "Serie", "X"}, oDatos.Datos.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))

@@ -115,6 +115,8 @@ Public Class PruebasFunciones
             Assert.Contains(CInt(eTipo).ToString, Claves(rtAppFunction.TablaTipos(), "ID"))
         Next
         Assert.Equal(CInt(rtAppFunction.CommandType.SQL), CInt(EnumTipoComando.SentenciaSql))
+        Assert.Equal({"1", "2", "3"}, Claves(Menus.DataSourceTypeMenu(), "ID"))
+        Assert.Equal("Instrucción SQL", Menus.DataSourceTypeMenu().Select("ID = '" & CInt(rtAppFunction.CommandType.SQL) & "'").Single()("Nombre"))
         Assert.Equal(CInt(rtAppFunction.EventFunction.OnAccept), CInt(EnumEventoFuncion.FuncionDeGuardado))
         Assert.Equal(CInt(rtAppFunction.EventFunction.OnValidate), CInt(EnumEventoFuncion.FuncionDeValidacion))
         Assert.Contains(CInt(EnumEventoFuncion.FuncionDeValidacion).ToString, Claves(rtAppFunction.TablaEventos(), "ID"))

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Threading
 
 ''' <summary>
-''' Background tasks and the schema file of a migration.
+''' Background tasks, the schema file of a migration and the settings file of a data source.
 ''' </summary>
 Public Class PruebasProcesos
 
@@ -82,6 +82,23 @@ Public Class PruebasProcesos
             File.Delete(sArchivo)
         End Try
         Assert.StartsWith("Migración: ", Assert.Throws(Of Exception)(Function() New bdMigracion(sArchivo)).Message)
+    End Sub
+
+    <Fact>
+    Public Sub OrigenDeDatosSeGuardaEnXmlYSeLeeDeNuevo()
+        Dim oOrigen As New rtAppDataSource With {.DataSourceID = 7, .DataSourceTypeID = rtAppDataSource.DataSourceType.MSSQLServer,
+                                                 .DataSource = "srv", .Catalog = "db", .User = "u", .Password = "p"}
+        Dim xmlDocumento As New Xml.XmlDocument
+        oOrigen.AgregarElementoXML(xmlDocumento)
+        Dim sArchivo As String = Path.GetTempFileName()
+        Try
+            xmlDocumento.Save(sArchivo)
+            Dim oLeido As New rtAppDataSource(sArchivo)
+            Assert.Equal((7L, rtAppDataSource.DataSourceType.MSSQLServer, "srv", "db", "u", "p"),
+                         (oLeido.DataSourceID, oLeido.DataSourceTypeID, oLeido.DataSource, oLeido.Catalog, oLeido.User, oLeido.Password))
+        Finally
+            File.Delete(sArchivo)
+        End Try
     End Sub
 
 End Class

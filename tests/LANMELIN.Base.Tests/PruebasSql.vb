@@ -1,8 +1,9 @@
 Imports LANMELIN.Base.NucleoBaseDatos.GeneradorSQL
 
 ''' <summary>
-''' SQL text built by GeneradorSQL and the connection strings of BaseDatos. No connection is
-''' opened: only the type and catalog of BaseDatos.ConexionActual are read.
+''' SQL text built by GeneradorSQL, TablaBase and their callers, and the connection strings of
+''' BaseDatos. No connection is opened: only the type and catalog of BaseDatos.ConexionActual
+''' are read.
 ''' </summary>
 Public Class PruebasSql
 
@@ -34,6 +35,44 @@ Public Class PruebasSql
         Finally
             BaseDatos.ConexionActual = oAnterior
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Runs the call on a connection of no known type: the instruction is built but never sent,
+    ''' and comes back in the error's MensajeExtra.
+    ''' </summary>
+    Private Shared Function InstruccionSinEnviar(aLlamada As Action) As String
+        Dim oAnterior As ConexionBaseDatos = BaseDatos.ConexionActual
+        Try
+            BaseDatos.ConexionActual.Tipo = CType(9, ConexionBaseDatos.TipoConexion)
+            Return Assert.Throws(Of rtExcepcion)(aLlamada).MensajeExtra
+        Finally
+            BaseDatos.ConexionActual = oAnterior
+        End Try
+    End Function
+
+    <Fact>
+    Public Sub InstruccionesConservanSusValoresYUnenSusFiltros()
+        Assert.Equal("Instruccion: INSERT INTO rtAppFunction ( [Command],[Filter] )  SELECT 'UPDATE T SET A=@2 WHERE B=@1','Zona=''N''';",
+                     InstruccionSinEnviar(Sub() TablaBase.s("rtAppFunction").Agregar({"[Command]='UPDATE T SET A=@2 WHERE B=@1'", "[Filter]='Zona=''N'''"})))
+        Assert.Equal("Instruccion: SELECT * FROM engModuleParameter WHERE [ModuleID]=3 And [ParameterKey]='Serie'",
+                     InstruccionSinEnviar(Sub() xeEngModuleParameter.Existe(3, "Serie")))
+    End Sub
+
+    <Fact>
+    Public Sub ProcesadorBuscaCadaTablaDeDatosPorTodasSusValidaciones()
+        Dim dsDatos As New DataSet
+        Dim dtValidaciones As DataTable = dsDatos.Tables.Add("(Validaciones)")
+        dtValidaciones.Columns.Add("tabla")
+        dtValidaciones.Columns.Add("columna")
+        dtValidaciones.Rows.Add("Clientes", "id")
+        dtValidaciones.Rows.Add("Clientes", "zona")
+        Dim dtClientes As DataTable = dsDatos.Tables.Add("Clientes")
+        dtClientes.Columns.Add("id")
+        dtClientes.Columns.Add("zona")
+        dtClientes.Rows.Add("5", "N")
+        Assert.Equal("Instruccion: SELECT * FROM Clientes WHERE id=5 And zona=N",
+                     InstruccionSinEnviar(Sub() Call New lanmelinProcesadorDatos(dsDatos).ProcesarBaseDatos("id")))
     End Sub
 
     <Fact>

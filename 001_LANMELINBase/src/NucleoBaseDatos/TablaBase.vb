@@ -107,7 +107,7 @@ Public Class TablaBase
             Dim aValor(aSentencias.Length - 1) As String
             Dim lCont As Long = 0
             For Each sSentencia As String In aSentencias
-                Dim aSS() As String = sSentencia.Split("="c)
+                Dim aSS() As String = sSentencia.Split(New Char() {"="c}, 2)
                 If aSS.Length < 2 Then
                     Throw New Exception(sSentencia & " Sentencia no válida.")
                 End If
