@@ -38,15 +38,16 @@ Public Class lanmelinProcesadorDatos
 
         Try
             Dim lContador As Long = 0
+            Dim dtValidaciones As DataTable = TablaValidaciones()
             For Each oTabla As DataTable In ConjuntoDatos.Tables
-                If oTabla Is TablaValidaciones() Then Continue For
+                If oTabla Is dtValidaciones Then Continue For
                 Dim oTablaBD As TablaBase = TablaBase.s(oTabla.TableName)
                 For Each oColumna As DataColumn In oTabla.Columns
                     oTablaBD.AgregarColumna(oColumna.ColumnName)
                 Next
 
                 ' Picks the validation rows whose "tabla" value equals this table's name.
-                Dim oValidaciones As DataRow() = TablaValidaciones.Select("tabla='" & oTabla.TableName & "'")
+                Dim oValidaciones As DataRow() = dtValidaciones.Select("tabla='" & oTabla.TableName & "'")
                 ' With no validation rows this is a zero-length array, so the view gets no filter.
                 Dim sFiltro(oValidaciones.Length - 1) As String
                 Dim lIndice As Long = 0

@@ -192,18 +192,20 @@ Public Class PruebasCadenas
     Public Sub CarpetasDelAnfitrionSiguenAProgramFiles()
         Dim sAnterior As String = Environment.GetEnvironmentVariable("ProgramFiles")
         Dim sProgramas As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Dim sProgramasX86 As String = sProgramas & " (x86)"
         Try
             Environment.SetEnvironmentVariable("ProgramFiles", sProgramas)
             Dim sInstalacion As String = XEngine.CarpetaInstalacion()
             Assert.StartsWith(sProgramas & Path.DirectorySeparatorChar, sInstalacion)
             Dim sSubcarpeta As String = sInstalacion.Substring(sProgramas.Length + 1)
             Assert.Equal("C:\" & sSubcarpeta, XEngine.CarpetaDatos())
-            Directory.CreateDirectory(Path.Combine(sProgramas & " (x86)", sSubcarpeta))
-            Assert.Equal(Path.Combine(sProgramas & " (x86)", sSubcarpeta), XEngine.CarpetaInstalacion())
-            Assert.Equal(Path.Combine(sProgramas & " (x86)", sSubcarpeta, "Icons"), XEngine.CarpetaIconos())
+            Dim sInstalacionX86 As String = Path.Combine(sProgramasX86, sSubcarpeta)
+            Directory.CreateDirectory(sInstalacionX86)
+            Assert.Equal(sInstalacionX86, XEngine.CarpetaInstalacion())
+            Assert.Equal(Path.Combine(sInstalacionX86, "Icons"), XEngine.CarpetaIconos())
         Finally
             Environment.SetEnvironmentVariable("ProgramFiles", sAnterior)
-            If Directory.Exists(sProgramas & " (x86)") Then Directory.Delete(sProgramas & " (x86)", True)
+            If Directory.Exists(sProgramasX86) Then Directory.Delete(sProgramasX86, True)
         End Try
     End Sub
 
