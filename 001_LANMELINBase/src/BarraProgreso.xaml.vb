@@ -45,9 +45,13 @@ Public Class BarraProgreso : Inherits UserControl
 
 #Region "Metodos"
 
+    Private Sub BarraProgreso_SizeChanged(sender As Object, e As SizeChangedEventArgs) Handles Me.SizeChanged
+        DibujarProgreso()
+    End Sub
+
     Private Sub DibujarProgreso()
-        ' Only the two setters call this, so a resize keeps the old margin. A zero ValorMaximo
-        ' throws on conversion and the empty Catch leaves the margin unchanged.
+        ' The two setters and every resize call this, so the margin follows the current width. A
+        ' zero ValorMaximo throws on conversion and the empty Catch leaves the margin unchanged.
         Try
             Dim AnchoBarraProgreso As Integer = Me.brdPrincipal.ActualWidth - 4
             ' Example: ActualWidth 204, ValorMaximo 100 and Valor 50 give a bar width of 200,

@@ -131,7 +131,7 @@ Public Class BarraTitulo : Inherits UserControl
             Case PielEstilo.Office2013
                 Dim ColorNegro As New SolidColorBrush(Colors.White)
                 Dim ColorAzul As New SolidColorBrush(Color.FromArgb(255, 115, 117, 115))
-                Dim ColorHover As New SolidColorBrush(Color.FromArgb(255, _Color.R + 173, _Color.G + 142, _Color.B + 91))
+                Dim ColorHover As New SolidColorBrush(Color.FromArgb(255, Math.Min(_Color.R + 173, 255), Math.Min(_Color.G + 142, 255), Math.Min(_Color.B + 91, 255)))
                 Dim ColorBarraTitulo As New SolidColorBrush(_Color)
                 Me.lblTitulo.Foreground = New SolidColorBrush(Color.FromArgb(255, 66, 69, 66))
             Case PielEstilo.Office2016

@@ -97,9 +97,9 @@ Public Class BotonTitulo
             Case BarraTitulo.PielEstilo.Office2013
                 PincelFondoReposo = New SolidColorBrush(Colors.White)
                 PincelIconoReposo = New SolidColorBrush(Color.FromArgb(255, 115, 117, 115))
-                ' Offsets are added per channel, so each sum must stay within 255: R up to 82, G
-                ' up to 113, B up to 164. With black the hover background is (173, 142, 91).
-                PincelFondoActivo = New SolidColorBrush(Color.FromArgb(255, _Color.R + 173, _Color.G + 142, _Color.B + 91))
+                ' Offsets are added per channel and each sum stops at 255. With black the hover
+                ' background is (173, 142, 91); with white it is white.
+                PincelFondoActivo = New SolidColorBrush(Color.FromArgb(255, Math.Min(_Color.R + 173, 255), Math.Min(_Color.G + 142, 255), Math.Min(_Color.B + 91, 255)))
                 PincelIconoActivo = New SolidColorBrush(_Color)
 
             Case BarraTitulo.PielEstilo.Office2016 'EstiloOffice2016

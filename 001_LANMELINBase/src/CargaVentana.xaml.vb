@@ -6,8 +6,8 @@ Imports System.Windows.Media.Effects
 Imports System.Windows.Forms
 
 ''' <summary>
-''' Runs a list of methods on its own thread and marshals every property setter except
-''' TituloPositivo to the UI thread, so methods report progress through these properties.
+''' Runs a list of methods on its own thread and marshals every property setter to the UI
+''' thread, so methods report progress through these properties.
 ''' </summary>
 Public Class CargaVentana
 #Region "Miembros públicos"

@@ -353,7 +353,9 @@ Public Class rtCorreo
                 Throw New System.Exception("No se establecio la configuracion de envio.")
             End If
 
-            ClienteSMTP.Send(MensajeCorreo)
+            Using mailMensaje As Net.Mail.MailMessage = MensajeCorreo(), smtClient As Net.Mail.SmtpClient = ClienteSMTP()
+                smtClient.Send(mailMensaje)
+            End Using
         Catch ex As Exception
             ProcesarExcepcion(ex, "rtCorreo.Enviar", False, Nothing, False)
         End Try
@@ -394,7 +396,7 @@ Public Class rtCorreo
                 .Credentials = New System.Net.NetworkCredential(Configuracion.UserName, Configuracion.Password)
                 .Port = Configuracion.SMTPPort
                 .Host = Configuracion.SMTPServer
-                .EnableSsl = False
+                .EnableSsl = True
                 .Timeout = 15000
             End With
 

@@ -17,9 +17,10 @@ Public Class NucleoDatos
             Dim sNombreCaseInsensitive As String = "[" & sNombre.ToUpper() & sNombre.ToLower() & "]"
             ' The tag name becomes a character class repeated for its length, so either case is
             ' accepted. For example, "group" gives "[GROUPgroup]{5}". InnerText uses [\W\w] to
-            ' cross newlines, and it is greedy, so the match runs to the last closing tag of that
-            ' name. This keeps nested sections of the same name inside the outer one.
-            Dim sPatron As String = String.Format("\<{0}{1}\ ?(?<Arguments>[^\>\<]*)\ ?\>(?<InnerText>[\W\w]+)\<\/{0}{1}\>", sNombreCaseInsensitive, sLongNombre)
+            ' cross newlines and counts the opening and closing tags of that name (Nivel), so the
+            ' match ends at the tag that closes its own opening one: nested sections of the same
+            ' name stay inside the outer one, and sibling sections match one by one.
+            Dim sPatron As String = String.Format("\<{0}{1}\ ?(?<Arguments>[^\>\<]*)\ ?\>(?<InnerText>(?>\<{0}{1}[^\>\<]*\>(?<Nivel>)|\<\/{0}{1}\>(?<-Nivel>)|(?!\<\/?{0}{1})[\W\w])+(?(Nivel)(?!)))\<\/{0}{1}\>", sNombreCaseInsensitive, sLongNombre)
             Return sPatron
         Catch ex As Exception
             Return NucleoLANMELIN.Excepciones.ProcesarExcepcion(ex, "NucleoDatos.PatronNodo", False, Nothing, False)
@@ -199,7 +200,7 @@ Public Class NucleoDatos
                                     bObtenerArgumentos = True
                                     lNiveles = 1
                                 End If
-                            ElseIf (CStr(cCaracter) = "(" AndAlso sDefinicion.Length > 2) Then
+                            ElseIf (CStr(cCaracter) = "(" AndAlso sDefinicion.Length > 0) Then
                                 sDefinicion &= cCaracter
                                 bObtenerArgumentos = True
                                 lNiveles = 1
@@ -565,10 +566,9 @@ Public Class NucleoDatos
                         End If
                     End If
                     lsAgrupaciones.Add(New Detalle(sNombreDetalle, moAgrupacion.Groups("InnerText").Value))
-                    ' Only the inner text is swapped for the placeholder, so the detail tags stay
-                    ' in the template around it. Every other copy of the same inner text is
-                    ' replaced as well.
-                    sbPlantilla.Replace(moAgrupacion.Groups("InnerText").Value, String.Format("<[det{0}]>", sNombreDetalle))
+                    ' The whole node, tags included, is swapped for the placeholder, as groups do.
+                    ' Every other copy of the same node is replaced as well.
+                    sbPlantilla.Replace(moAgrupacion.Value, String.Format("<[det{0}]>", sNombreDetalle))
                 Next
                 sPlantilla = sbPlantilla.ToString
                 Return lsAgrupaciones

@@ -88,12 +88,13 @@ Public Class bdMigracion
     ''' <param name="sArchivo"></param>
     ''' <remarks></remarks>
     Public Sub Guardar(sArchivo As String)
+        Dim xw As XmlTextWriter = Nothing
         Try
             ' The path is stored before the file is opened, so Archivo already reports the new
             ' path if writing fails.
             _Archivo = sArchivo
             ' This creates the file or overwrites an existing one at that path.
-            Dim xw As New XmlTextWriter(Archivo, System.Text.Encoding.UTF8)
+            xw = New XmlTextWriter(Archivo, System.Text.Encoding.UTF8)
             xw.Formatting = Formatting.Indented
             ' With False, the declaration carries standalone="no".
             xw.WriteStartDocument(False)
@@ -144,10 +145,12 @@ Public Class bdMigracion
             Next
             xw.WriteEndElement()
             xw.Flush()
-            xw.Close()
         Catch ex As Exception
             ' Callers receive a plain Exception that carries only the prefixed message.
             Throw New Exception("Guardar Migración: " & ex.Message)
+        Finally
+            ' The file is closed whether or not writing failed.
+            If xw IsNot Nothing Then xw.Close()
         End Try
     End Sub
 #End Region

@@ -40,7 +40,8 @@ Public Class lanmelinProcesadorDatos
             Dim lContador As Long = 0
             Dim dtValidaciones As DataTable = TablaValidaciones()
             For Each oTabla As DataTable In ConjuntoDatos.Tables
-                If oTabla Is dtValidaciones Then Continue For
+                ' The validations table is not data, and a table with no rows has nothing to push.
+                If oTabla Is dtValidaciones OrElse oTabla.Rows.Count = 0 Then Continue For
                 Dim oTablaBD As TablaBase = TablaBase.s(oTabla.TableName)
                 For Each oColumna As DataColumn In oTabla.Columns
                     oTablaBD.AgregarColumna(oColumna.ColumnName)
@@ -53,8 +54,7 @@ Public Class lanmelinProcesadorDatos
                 Dim lIndice As Long = 0
                 For Each oValidacion As DataRow In oValidaciones
                     ' Filters use only the first row and are unquoted, for example column "id"
-                    ' with value 5 gives "id=5". An empty table throws here, and the catch stops
-                    ' all remaining tables.
+                    ' with value 5 gives "id=5".
                     sFiltro(lIndice) = oValidacion("columna") & "=" & oTabla.Rows(0).Item(oValidacion("columna"))
                     lIndice += 1
                 Next

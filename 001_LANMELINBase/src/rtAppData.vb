@@ -113,10 +113,12 @@ Public Class rtAppData
     End Sub
 
     Private _TablaDatos As DataTable
+    Private _IdsTablaDatos As String
 
     ''' <summary>
     ''' The loaded table is cached. The cache is shared with ObtenerTablaIn, so a table loaded
-    ''' by either method is returned by both until bRecargar is True.
+    ''' by either method is returned here until bRecargar is True; ObtenerTablaIn returns it only
+    ''' for the same id list.
     ''' </summary>
     Public Function ObtenerTabla(Optional bRecargar As Boolean = False) As DataTable
         Try
@@ -127,6 +129,7 @@ Public Class rtAppData
             ' DataValue is used as the name passed to TablaBase.s, not as query text here.
             tbNodoDatos = TablaBase.s(DataValue)
             _TablaDatos = tbNodoDatos.CrearVista().Tabla
+            _IdsTablaDatos = Nothing
             Return _TablaDatos
         Catch ex As Exception
             Return NucleoLANMELIN.Excepciones.ProcesarExcepcion(ex, "rtAppData.ObtenerTabla", False, Nothing, False)
@@ -136,7 +139,7 @@ Public Class rtAppData
 
     Public Function ObtenerTablaIn(lIds As String, Optional bRecargar As Boolean = False) As DataTable
         Try
-            If _TablaDatos IsNot Nothing AndAlso bRecargar = False Then
+            If _TablaDatos IsNot Nothing AndAlso bRecargar = False AndAlso String.Equals(_IdsTablaDatos, lIds) Then
                 Return _TablaDatos
             End If
             ' An empty id list returns a fresh empty table and leaves the cache unchanged.
@@ -147,6 +150,7 @@ Public Class rtAppData
             tbNodoDatos = TablaBase.s(DataValue)
             ' The ids in lIds are matched against the column named by PrimaryKey.
             _TablaDatos = tbNodoDatos.CrearVista(lIds, PrimaryKey).Tabla
+            _IdsTablaDatos = lIds
             Return _TablaDatos
         Catch ex As Exception
             Return NucleoLANMELIN.Excepciones.ProcesarExcepcion(ex, "rtAppData.ObtenerTablaIn", False, Nothing, False)

@@ -133,9 +133,8 @@ Public Class rtAppFunction
                 CommandTypeID = Val(.Item("CommandTypeID").ToString)
                 Command = .Item("Command").ToString
                 StoredProcedure = .Item("StoredProcedure").ToString
-                ' CBool fails on an empty or non-boolean string. The Catch then leaves the later
-                ' steps, including the rewrite below, undone.
-                RunOnce = CBool(.Item("RunOnce").ToString)
+                ' An empty or non-boolean value reads as False.
+                RunOnce = LogicoValido(.Item("RunOnce"))
 
                 ' Rows with an empty Command are rewritten on load: the stored procedure name
                 ' moves into Command, the type becomes StoredProcedure, FunctionName moves into

@@ -47,7 +47,7 @@ Public Class rtApplication
     Public Sub Control_ValorActualizado()
         Try
             'assert se estan lanzando cuando tiene el ThrowFunction
-            If TablaParametros.Columns.Contains("LanzarFcn") Then
+            If TablaParametros IsNot Nothing AndAlso TablaParametros.Columns.Contains("LanzarFcn") Then
                 For Each row As DataRow In TablaParametros.Rows
                     Dim sFuncion = ObtenerParametroValor("AppThrowFcn")
                     sFuncion = ProcesarCadena(sFuncion, row, "AccesoFacil")
@@ -566,6 +566,7 @@ Public Class rtApplication
                     If Aplicacion.ErrorEjecucion() Then
                         Throw New Exception("Error al ejecutar")
                     End If
+                    pjCurrentFunction = pjFunction
                     pjFunction.EjecutarFuncion()
 
                 Next
@@ -582,6 +583,7 @@ Public Class rtApplication
                         ' RunOnce functions run against the first row only, and their result is
                         ' copied into the Fcn: column of every row. This needs TablaParametros to
                         ' hold at least one row.
+                        pjCurrentFunction = pjFunction
                         Dim valSal = pjFunction.EjecutarFuncion(TablaParametros.Rows(0))
                         If pjFunction.CommandTypeID = EnumTipoComando.SentenciaSql Then
                             If TablaParametros.Columns.Contains("Fcn:" & pjFunction.FunctionName) Then
@@ -603,6 +605,7 @@ Public Class rtApplication
                             If Aplicacion.ErrorEjecucion() Then
                                 Throw New Exception("Error al ejecutar")
                             End If
+                            pjCurrentFunction = pjFunction
                             Dim valSal = pjFunction.EjecutarFuncion(row)
                             If pjFunction.CommandTypeID = EnumTipoComando.SentenciaSql Then
                                 If TablaParametros.Columns.Contains("Fcn:" & pjFunction.FunctionName) Then

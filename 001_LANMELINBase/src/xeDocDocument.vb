@@ -1196,11 +1196,10 @@ Public Class xeDocDocument
       Recalcular()
       'Guardar
       If bGuardar Then
-        ' The item is saved before the document. On an unsaved document it is therefore stored
-        ' with DocumentID 0. GuardarDocumento then sets the new ID on the items but does not call
-        ' their Guardar.
-        xdiDocumentItem.Guardar(False)
+        ' The document is saved first, so an unsaved document gets its ID and GuardarDocumento
+        ' sets it on the items before the item is stored.
         GuardarDocumento()
+        xdiDocumentItem.Guardar(False)
       End If
       Recalcular()
     Catch ex As Exception
@@ -1321,17 +1320,17 @@ Public Class xeDocDocument
         ' SubTotal is the plain sum of item Totals, before any discount, tax or retention.
         SubTotal += xdiPartida.Total
         ' Rates are fractions applied to each item's Total, so TaxPerc "0.16" on an item of 500
-        ' adds 80. CDbl parses with the current culture, so the stored decimal separator must
-        ' match it.
-        TotalTax += xdiPartida.Total * CDbl(xdiPartida.TaxPerc)
-        TotalRetention += xdiPartida.Total * CDbl(xdiPartida.RetentionPerc)
-        TotalDiscount += xdiPartida.Total * CDbl(xdiPartida.DiscountPerc)
+        ' adds 80. NumeroValido reads them with "." as the decimal separator, and an empty or
+        ' non-numeric rate counts as 0.
+        TotalTax += xdiPartida.Total * NumeroValido(xdiPartida.TaxPerc)
+        TotalRetention += xdiPartida.Total * NumeroValido(xdiPartida.RetentionPerc)
+        TotalDiscount += xdiPartida.Total * NumeroValido(xdiPartida.DiscountPerc)
       Next
-      ' TotalDiscount ends as SubTotal times DiscountGlobalPerc read as a fraction, and this
-      ' figure is what enters Total. For example, SubTotal 1000 with DiscountGlobalPerc "0.1"
-      ' gives 100. If DiscountGlobalPerc is empty or not numeric, CDbl throws. The handler then
-      ' leaves the totals as summed so far and TotalLetter unchanged.
-      TotalDiscount = SubTotal * CDbl(DiscountGlobalPerc)
+      ' The global discount, SubTotal times DiscountGlobalPerc read as a fraction, is added to
+      ' the items' own discounts, and the sum is what enters Total. For example, SubTotal 1000
+      ' with DiscountGlobalPerc "0.1" and no item discounts gives 100. An empty
+      ' DiscountGlobalPerc adds nothing.
+      TotalDiscount += SubTotal * NumeroValido(DiscountGlobalPerc)
       ' Example: SubTotal 1000, TotalDiscount 100, TotalRetention 40 and TotalTax 160 give 1000 -
       ' (100 + 40) + 160 = 1020. Retention is subtracted like the discount. Tax was taken on the
       ' item totals before the global discount.

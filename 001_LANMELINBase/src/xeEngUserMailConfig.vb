@@ -148,7 +148,7 @@ Public Class xeEngUserMailConfig
     End Property
 
     Public Sub New()
-        MyBase.New("engUserMailConfiguration", "UserMailConfigID", 0)
+        MyBase.New("engUserMailConfig", "UserMailConfigID", 0)
     End Sub
 
     Public Sub New(ByVal lUserMailConfigID As Long)
@@ -172,38 +172,38 @@ Public Class xeEngUserMailConfig
     ''' </summary>
     Public Sub EnviarCorreo(ByVal aDireccionesCorreo() As String, ByVal sAsunto As String, ByVal sMensaje As String, ByVal aAdjuntos() As String, ByVal bEsSsl As Boolean)
         Try
-            Dim msg As New MailMessage
-            Dim smtp As New SmtpClient
-            For Each sDireccion As String In aDireccionesCorreo
-                ' Each entry is parsed by MailAddressCollection.Add. An entry may hold several
-                ' comma-separated addresses, and a malformed one throws.
-                msg.To.Add(sDireccion)
-            Next
-            ' The display name uses the system default encoding, while the subject and body are
-            ' UTF-8.
-            msg.From = New MailAddress(EmailAddress, UserFullName, Encoding.Default)
-            msg.SubjectEncoding = Encoding.UTF8
-            msg.Subject = sAsunto
-            msg.Body = sMensaje
-            msg.BodyEncoding = Encoding.UTF8
-            msg.IsBodyHtml = True
-            msg.Priority = MailPriority.High
+            Using msg As New MailMessage, smtp As New SmtpClient
+                For Each sDireccion As String In aDireccionesCorreo
+                    ' Each entry is parsed by MailAddressCollection.Add. An entry may hold several
+                    ' comma-separated addresses, and a malformed one throws.
+                    msg.To.Add(sDireccion)
+                Next
+                ' The display name uses the system default encoding, while the subject and body are
+                ' UTF-8.
+                msg.From = New MailAddress(EmailAddress, UserFullName, Encoding.Default)
+                msg.SubjectEncoding = Encoding.UTF8
+                msg.Subject = sAsunto
+                msg.Body = sMensaje
+                msg.BodyEncoding = Encoding.UTF8
+                msg.IsBodyHtml = True
+                msg.Priority = MailPriority.High
 
-            For Each sAdjunto As String In aAdjuntos
-                ' Each entry is a file path opened from disk. A missing file throws before
-                ' anything is sent.
-                msg.Attachments.Add(New System.Net.Mail.Attachment(sAdjunto))
-            Next
+                For Each sAdjunto As String In aAdjuntos
+                    ' Each entry is a file path opened from disk. A missing file throws before
+                    ' anything is sent.
+                    msg.Attachments.Add(New System.Net.Mail.Attachment(sAdjunto))
+                Next
 
-            smtp.Credentials = New NetworkCredential(Me.UserName, Me.Password)
-            ' The port is stored as text and converted implicitly. A non-numeric value throws.
-            smtp.Port = Me.SMTPPort
-            smtp.Host = Me.SMTPServer
+                smtp.Credentials = New NetworkCredential(Me.UserName, Me.Password)
+                ' The port is stored as text and converted implicitly. A non-numeric value throws.
+                smtp.Port = Me.SMTPPort
+                smtp.Host = Me.SMTPServer
 
-            smtp.EnableSsl = bEsSsl
-            ' The timeout is in milliseconds, so 10000 is 10 seconds for the synchronous Send.
-            smtp.Timeout = 10000
-            smtp.Send(msg)
+                smtp.EnableSsl = bEsSsl
+                ' The timeout is in milliseconds, so 10000 is 10 seconds for the synchronous Send.
+                smtp.Timeout = 10000
+                smtp.Send(msg)
+            End Using
         Catch ex As Exception
             ProcesarExcepcion(ex, "xeEngUserConfig.EnviarCorreo", False, Nothing, False)
         End Try

@@ -376,13 +376,14 @@ Public Class xeOrgBusinessEntity
         Try
             If lBusinessEntityID > 0 Then
                 ' The object is added before its main information is loaded. If that load fails,
-                ' it stays cached with InformacionEmpresa set to Nothing. Calling this constructor
+                ' the Catch takes it out of the cache again. Calling this constructor
                 ' for an id already in the list adds a second entry, and lookups return the first
                 ' one, which is why EmpresaID checks the list before constructing.
                 Empresas.Add(Me)
                 InformacionEmpresa = xeOrgBusinessEntityMainInfo.InformacionEmpresaID(lBusinessEntityID)
             End If
         Catch ex As Exception
+            Empresas.Remove(Me)
             NucleoLANMELIN.Excepciones.ProcesarExcepcion(ex, "xeOrgBusinessEntity.New", False, Nothing, False)
         Finally
 

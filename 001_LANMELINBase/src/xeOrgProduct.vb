@@ -548,11 +548,11 @@ Public Class xeOrgProduct
                 Else
                     Me.TipoImpuesto = New xeEngTaxType(_TaxTypeID)
                 End If
-                ' Only detail items whose tax is a retention copy their TaxPerc here. With several
-                ' such items the last one wins. With none, TaxPerc keeps its previous value and is
-                ' not cleared.
+                ' Only detail items whose tax is not a retention copy their TaxPerc here, as in
+                ' the constructors and in xeDocDocumentItem. With several such items the last one
+                ' wins. With none, TaxPerc keeps its previous value and is not cleared.
                 For Each titem As xeEngTaxTypeItem In Me.TipoImpuesto.Detalle
-                    If titem.Impuesto.Retention = True Then
+                    If titem.Impuesto.Retention = False Then
                         ' This assigns through the property, not the field, so the new percentage
                         ' is recorded with EstablecerPropiedad like any other change.
                         Me.TaxPerc = titem.TaxPerc
@@ -1156,7 +1156,7 @@ Public Class xeOrgProduct
             ' This loads the tax type for whatever _TaxTypeID holds at this point. It skips the
             ' below-1 check that the other constructor and the TaxTypeID setter apply.
             Me.TipoImpuesto = New xeEngTaxType(Me._TaxTypeID)
-            ' Unlike the TaxTypeID setter and the ID constructor, this loop takes TaxPerc from the
+            ' Like the TaxTypeID setter and the ID constructor, this loop takes TaxPerc from the
             ' items that are not retentions, and the last such item wins.
             For Each titem As xeEngTaxTypeItem In Me.TipoImpuesto.Detalle
                 If titem.Impuesto.Retention = False Then
@@ -1190,7 +1190,7 @@ Public Class xeOrgProduct
                 Return
             End If
             For Each titem As xeEngTaxTypeItem In Me.TipoImpuesto.Detalle
-                If titem.Impuesto.Retention = True Then
+                If titem.Impuesto.Retention = False Then
                     Me.TaxPerc = titem.TaxPerc
                 End If
             Next

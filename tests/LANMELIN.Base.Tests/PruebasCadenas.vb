@@ -32,6 +32,7 @@ Public Class PruebasCadenas
         Assert.Equal("", Cadenas.SinEspaciosAD("   "))
         Assert.Equal("ab", Cadenas.SinSaltos("a" & vbCrLf & "b"))
         Assert.Equal("'x'", Cadenas.CadenaComillaSimple("x"))
+        Assert.Equal("'O''Neil'", Cadenas.CadenaComillaSimple("O'Neil"))
         Assert.Equal("""x""", Cadenas.CadenaComillas("x"))
         Assert.Equal("[x]", Cadenas.CadenaCorchetes("x"))
     End Sub
@@ -90,8 +91,13 @@ Public Class PruebasCadenas
     Public Sub AgrupacionRepiteSuPlantillaPorValorYSuDetallePorFila()
         Dim oAgrupacion As New NucleoDatos.Agrupacion("Zona", "Zona", "Z=[Zona:Zona]<detail>[Zona:Cliente];</detail>")
         Dim nl As String = Environment.NewLine
-        Assert.Equal("Z=N<detail>Ana;" & nl & "Caro;" & nl & "</detail>" & nl & "Z=S<detail>Beto;" & nl & "</detail>" & nl,
+        Assert.Equal("Z=NAna;" & nl & "Caro;" & nl & nl & "Z=SBeto;" & nl & nl,
                      oAgrupacion.Resultado(TablaClientes()))
+        Dim sPlantilla As String = "<group nombre=""A"" columna=""Zona"">a</group>|<group nombre=""B"" columna=""Zona"">b<group columna=""Cliente"">c</group></group>"
+        Dim lsAgrupaciones As List(Of NucleoDatos.Agrupacion) = NucleoDatos.Agrupacion.ObtenerAgrupaciones(sPlantilla)
+        Assert.Equal("<[gpoA]>|<[gpoB]>", sPlantilla)
+        Assert.Equal({"a", "b<[gpoB]>"}, lsAgrupaciones.Select(Function(g) g.Plantilla))
+        Assert.Equal("c", lsAgrupaciones(1).SubAgrupaciones.Single.Plantilla)
     End Sub
 
     <Fact>
@@ -148,6 +154,17 @@ Public Class PruebasCadenas
         With oRegistro
             Assert.Equal(("", 0, 0L, 0.0, False, Date.MinValue), (.Nombre, .Cantidad, .ID, .Precio, .Activo, .Fecha))
         End With
+        Dim dtPrecio As New DataTable
+        dtPrecio.Columns.Add("Precio", GetType(Double))
+        dtPrecio.Rows.Add(3.5)
+        Dim oCultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-ES")
+            Datos.ObjetoRegistro(oRegistro, dtPrecio.Rows(0))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = oCultura
+        End Try
+        Assert.Equal(3.5, oRegistro.Precio)
     End Sub
 
     <Fact>

@@ -65,6 +65,7 @@ Public Class PruebasFunciones
         Dim oAnidada As NucleoDatos.Funcion = oFuncion.Argumentos(0).Funciones.Single
         Assert.Equal(("Igual", "a", "b"), (oAnidada.Nombre, oAnidada.ObtenerArgumentos(0), oAnidada.ObtenerArgumentos(1)))
         Assert.Empty(New NucleoDatos.Funcion("Hoy()").ObtenerArgumentos())
+        Assert.Equal("Si", New NucleoDatos.Argumento("Si(a)").Funciones.Single.Nombre)
     End Sub
 
     <Fact>

@@ -57,6 +57,8 @@ Public Class PruebasSql
                      InstruccionSinEnviar(Sub() TablaBase.s("rtAppFunction").Agregar({"[Command]='UPDATE T SET A=@2 WHERE B=@1'", "[Filter]='Zona=''N'''"})))
         Assert.Equal("Instruccion: SELECT * FROM engModuleParameter WHERE [ModuleID]=3 And [ParameterKey]='Serie'",
                      InstruccionSinEnviar(Sub() xeEngModuleParameter.Existe(3, "Serie")))
+        Assert.Equal("Instruccion: SELECT * FROM engUserMailConfig WHERE [UserMailConfigID]=0",
+                     InstruccionSinEnviar(Function() New xeEngUserMailConfig()))
     End Sub
 
     <Fact>
@@ -67,6 +69,7 @@ Public Class PruebasSql
         dtValidaciones.Columns.Add("columna")
         dtValidaciones.Rows.Add("Clientes", "id")
         dtValidaciones.Rows.Add("Clientes", "zona")
+        dsDatos.Tables.Add("Vacia").Columns.Add("id")
         Dim dtClientes As DataTable = dsDatos.Tables.Add("Clientes")
         dtClientes.Columns.Add("id")
         dtClientes.Columns.Add("zona")

@@ -90,9 +90,13 @@ Namespace My
                         s_WindowBeingCreated = New Global.System.Collections.Hashtable
                     End If
                     ' The type must be recorded before New T() runs, or the check above could
-                    ' never see a construction in progress.
+                    ' never see a construction in progress. It is removed once New T() ends.
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     Return Instance
                 End If

@@ -168,8 +168,13 @@ Namespace NucleoBaseDatos
         End Sub
         Public Sub Desconectar()
             Try
-                ConexionAccess.Close()
+                If Me.Tipo = TipoConexion.MSSqlServer Then
+                    ConexionSQLServer.Close()
+                Else
+                    ConexionAccess.Close()
+                End If
             Catch ex As Exception
+                NucleoLANMELIN.Excepciones.ProcesarExcepcion(ex, "ConexionBaseDatos.Desconectar", False, Nothing, False)
             End Try
         End Sub
         Public Function Comando(ByVal sInstruccionSQL As String, ByVal aParametros() As String, Optional ByVal eTipoComando As CommandType = CommandType.StoredProcedure)
@@ -311,12 +316,12 @@ Namespace NucleoBaseDatos
             End Try
         End Function
         ''' <summary>
-        ''' The query runs through BaseDatos.ConexionActual as CommandType.Text with no parameters.
+        ''' The query runs on this connection with the given command type and no parameters.
         ''' </summary>
         Public Function ObtenerTabla(ByVal sInstruccion As String, Optional ByVal ctTipoComando As CommandType = CommandType.Text) As DataTable
             Try
                 Dim tbResultado As New DataTable
-                BaseDatos.ConexionActual.Adaptador(sInstruccion, New String() {}, CommandType.Text).Fill(tbResultado)
+                Me.Adaptador(sInstruccion, New String() {}, ctTipoComando).Fill(tbResultado)
                 Return tbResultado
             Catch ex As Exception
                 Return NucleoLANMELIN.Excepciones.ProcesarExcepcion(ex, "ConexionBaseDatos.ObtenerTabla", False, Nothing, False)

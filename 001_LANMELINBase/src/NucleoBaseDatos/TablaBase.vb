@@ -76,6 +76,9 @@ Public Class TablaBase
     Public Sub Actualizar(ByVal aSentencias() As String, ByVal aFiltros() As String, Optional ByVal sOperadorCondicional As String = "Or")
         Dim sError As String = "No se pudo construir la instrucción SQL"
         Try
+            ' Copies, so the caller's arrays keep their own text.
+            aFiltros = CType(aFiltros.Clone, String())
+            aSentencias = CType(aSentencias.Clone, String())
             Dim lContador As Long = 0
             For Each Elemento As String In aFiltros
                 aFiltros(lContador) = "[" & Nombre & "]." & Elemento

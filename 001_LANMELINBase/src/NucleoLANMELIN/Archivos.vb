@@ -9,12 +9,12 @@ Public Class Archivos
             ' An existing file is deleted first, so the result holds only sDatos and never
             ' leftover content.
             If File.Exists(sArchivo) Then File.Delete(sArchivo)
-            Dim fs = File.Create(sArchivo)
-            ' GetBytes emits no byte order mark even with True, so the file starts directly with
-            ' the UTF-8 data bytes.
-            Dim arrContent As Byte() = (New UTF8Encoding(True)).GetBytes(sDatos)
-            fs.Write(arrContent, 0, arrContent.Length)
-            fs.Close()
+            Using fs = File.Create(sArchivo)
+                ' GetBytes emits no byte order mark even with True, so the file starts directly
+                ' with the UTF-8 data bytes.
+                Dim arrContent As Byte() = (New UTF8Encoding(True)).GetBytes(sDatos)
+                fs.Write(arrContent, 0, arrContent.Length)
+            End Using
         Catch ex As Exception
             Excepciones.ProcesarExcepcion(ex, "NulceoLANMELIN.Archivos.CrearArchivoTexto")
         End Try

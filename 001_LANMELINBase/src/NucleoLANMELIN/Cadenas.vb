@@ -107,7 +107,7 @@ Namespace NucleoLANMELIN
         ''' <remarks>Esta función se utiliza para integrar valores de tipo Cadena, a una consulta SQL.</remarks>
         Public Shared Function CadenaComillaSimple(sCadena As String) As String
             Try
-                CadenaComillaSimple = String.Format("'{0}'", sCadena)
+                CadenaComillaSimple = String.Format("'{0}'", Replace(sCadena, "'", "''"))
             Catch ex As Exception
                 Return Excepciones.ProcesarExcepcion(ex, "NulceoLANMELIN.Cadenas.CadenaComillas", False, Nothing, False)
             End Try
@@ -245,7 +245,7 @@ Namespace NucleoLANMELIN
                 Dim encArchivo As Encoding = Archivos.Codificacion(sArchivo)
 
                 Dim lectorArchivo As StreamReader
-                lectorArchivo = New StreamReader(sArchivo, System.Text.Encoding.Default)
+                lectorArchivo = New StreamReader(sArchivo, encArchivo)
                 Dim ArchivoTEXTO As String = lectorArchivo.ReadToEnd
                 lectorArchivo.Close()
 

@@ -19,10 +19,11 @@ Public Class Datos
                         If item.PropertyType.Name = "String" Then item.SetValue(oObjeto, .Item(item.Name).ToString, Nothing)
                         ' Val reads the leading number and stops at other text: "12abc" gives 12,
                         ' "1,234" gives 1, and "" or DBNull gives 0. CInt rounds halves to even,
-                        ' so 2.5 gives 2.
-                        If item.PropertyType.Name = "Int32" Then item.SetValue(oObjeto, CInt(Val(.Item(item.Name).ToString)), Nothing)
-                        If item.PropertyType.Name = "Int64" Then item.SetValue(oObjeto, CLng(Val(.Item(item.Name).ToString)), Nothing)
-                        If item.PropertyType.Name = "Double" Then item.SetValue(oObjeto, Val(.Item(item.Name).ToString), Nothing)
+                        ' so 2.5 gives 2. Numbers are written with the invariant culture, whose "."
+                        ' is the separator Val reads, whatever the machine's culture.
+                        If item.PropertyType.Name = "Int32" Then item.SetValue(oObjeto, CInt(Val(Convert.ToString(.Item(item.Name), Globalization.CultureInfo.InvariantCulture))), Nothing)
+                        If item.PropertyType.Name = "Int64" Then item.SetValue(oObjeto, CLng(Val(Convert.ToString(.Item(item.Name), Globalization.CultureInfo.InvariantCulture))), Nothing)
+                        If item.PropertyType.Name = "Double" Then item.SetValue(oObjeto, Val(Convert.ToString(.Item(item.Name), Globalization.CultureInfo.InvariantCulture)), Nothing)
                         If item.PropertyType.Name = "Boolean" Then item.SetValue(oObjeto, Cadenas.LogicoValido(.Item(item.Name).ToString), Nothing)
                         If item.PropertyType.Name = "DateTime" Then item.SetValue(oObjeto, Cadenas.FechaValido(.Item(item.Name)), Nothing)
                     End If

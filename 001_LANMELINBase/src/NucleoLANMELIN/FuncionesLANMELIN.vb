@@ -275,6 +275,7 @@ Namespace NucleoLANMELIN
                     oClsMain.XEngineLib = rtApplication.Aplicacion.ObjetoClsMain.XEngineLib
                     oClsMain.OpenForm(lID, 1, True)
                 End If
+                Return True
             Catch ex As Exception
                 AbrirDocumentoXE = False
                 ProcesarExcepcion(ex, "FuncionesLANMELIN.AbrirDocumentoXE", False, Nothing, False)
