@@ -241,9 +241,9 @@ Public Class CaptureWindow
         Try
             If Not IsNothing(Aplicacion.TablaParametros) Then
                 Matrices.Mostrar(Aplicacion.TablaParametros.DefaultView)
-            End If
 
-            GridDetalle.ItemsSource = Aplicacion.TablaParametros.DefaultView
+                GridDetalle.ItemsSource = Aplicacion.TablaParametros.DefaultView
+            End If
         Catch ex As Exception
             ProcesarExcepcion(ex, "vnaCaptura.SubMenuOpcionParametros_Click", True, Nothing, False)
         End Try
@@ -467,14 +467,14 @@ Public Class CaptureWindow
                 Me.Height = roHeight + 5
             End If
 
-            ' ActualHeight comes from the last layout pass, not from the Height assigned just
-            ' above.
-            Me.MaxHeight = Me.ActualHeight
+            ' The Height assigned just above, not ActualHeight, which still holds the last layout
+            ' pass and would cut off the new rows.
+            Me.MaxHeight = Me.Height
 
             ' AppFormWidth can only widen the window beyond the computed width, never narrow
             ' it.
             If Val(Aplicacion.ObtenerParametroValor("AppFormWidth")) > roWidth Then
-                Me.Width = Aplicacion.ObtenerParametroValor("AppFormWidth")
+                Me.Width = Val(Aplicacion.ObtenerParametroValor("AppFormWidth"))
             End If
 
             'Centrar
@@ -541,7 +541,8 @@ Public Class CaptureWindow
 #Region "Base de datos"
 
     ''' <summary>
-    ''' Runs under the progress overlay. EjecutarFunciones(False) performs the save actions.
+    ''' Runs under the progress overlay. EjecutarFunciones(False) performs the save actions. When
+    ''' one fails the window still closes, but as cancelled.
     ''' </summary>
     Public Sub Guardar(ByVal vnaVentana As CargaVentana)
 
@@ -551,8 +552,13 @@ Public Class CaptureWindow
 
             'Ejecutar elementos de guardar.
             Aplicacion.EjecutarFunciones(False)
+            ' A save function that fails keeps its error in its status instead of throwing.
+            If Aplicacion.ErrorEjecucion() Then
+                Throw New Exception("Error al ejecutar")
+            End If
 
         Catch ex As Exception
+            clsMain.Cancelado = True
             ProcesarExcepcion(ex, "vnaCaptura.btnGuardar_Click", True, Nothing, False)
         End Try
 

@@ -92,11 +92,11 @@ Public Class clsMain
                     tbl = New NucleoBaseDatos.TablaBase("engRibbonControl", True)
                     tblResult = tbl.CrearVista(New String() {NucleoBaseDatos.GeneradorSQL.InCondicion("ControlExecute", "AccesoFacil.Identificar", "'", "=")}, "Or").Tabla
                     If tblResult.Rows.Count > 0 Then
-                        ' Rewrites the placeholder ControlExecute to the control's own ID, so
-                        ' later launches pass the ID directly; for ControlID 37 it becomes
-                        ' "AccesoFacil.37". Only the first matching row is used.
+                        ' Rewrites the placeholder ControlExecute of the first matching control to
+                        ' its own ID, so later launches pass the ID directly; for ControlID 37 it
+                        ' becomes "AccesoFacil.37". Other controls keep the placeholder.
                         tbl.Actualizar(New String() {NucleoBaseDatos.GeneradorSQL.InSentencia("ControlExecute", "AccesoFacil." & tblResult.Rows(0)!ControlID, "'")}, _
-                        New String() {NucleoBaseDatos.GeneradorSQL.InCondicion("ControlExecute", "AccesoFacil.Identificar", "'", "=")}, "Or")
+                        New String() {NucleoBaseDatos.GeneradorSQL.InCondicion("ControlExecute", "AccesoFacil.Identificar", "'", "="), NucleoBaseDatos.GeneradorSQL.InCondicion("ControlID", tblResult.Rows(0)!ControlID, "", "=")}, "And")
                         Return Val(tblResult.Rows(0)!ControlID)
                     Else
                         Throw New Exception("Reinicie el programa para usar este control.")
@@ -105,7 +105,8 @@ Public Class clsMain
             End If
             Return sFunctionName
         Catch ex As Exception
-            Return NucleoLANMELIN.Excepciones.ProcesarExcepcion(ex, "clsMain.ObenerAppID", True, Nothing, False)
+            ' Rethrown, so ExecuteFunction shows it and stops instead of running with no ID.
+            Return NucleoLANMELIN.Excepciones.ProcesarExcepcion(ex, "clsMain.ObenerAppID", False, Nothing, False)
         End Try
     End Function
     Public Shared Function DirectorioAccesoFacil()

@@ -238,9 +238,10 @@ Partial Public Class ucControl
 
     Private Sub dtpFecha_LostFocus(sender As Object, e As RoutedEventArgs) Handles dtpFecha.LostFocus
         Try
+            ' A cleared date is stored as empty.
             For Each fila As DataRow In aplicacion.tablaparametros.Rows
-                fila("Ctl:" & _Control.ControlCaption) = dtpFecha.SelectedDate
-                _Control.Valor = dtpFecha.SelectedDate.Value
+                fila("Ctl:" & _Control.ControlCaption) = If(CObj(dtpFecha.SelectedDate), DBNull.Value)
+                _Control.Valor = dtpFecha.SelectedDate
             Next
             RaiseEvent ValorActualizado()
         Catch ex As Exception

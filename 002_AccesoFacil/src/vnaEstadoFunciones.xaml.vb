@@ -30,6 +30,14 @@ Public Class vnaEstadoFunciones
             MsgBox(ex.Message)
         End Try
     End Sub
+    ''' <summary>
+    ''' The status handlers go with the window, so a closed window is no longer refreshed.
+    ''' </summary>
+    Private Sub Window_Closed(sender As Object, e As EventArgs) Handles Me.Closed
+        For Each Fcn As rtAppFunction In Aplicacion.Funciones
+            RemoveHandler Fcn.EstadoCambio, AddressOf Me.Fcn_EstadoCambio
+        Next
+    End Sub
     Public Sub EjecutarFunciones()
         Try
             Aplicacion.Ejecutar(Nothing)
