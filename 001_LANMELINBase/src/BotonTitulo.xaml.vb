@@ -280,12 +280,13 @@ Public Class BotonTitulo
 #End Region
 
     Private Sub Button_MouseEnter(sender As Object, e As Input.MouseEventArgs)
-        ' Lines get the hover brush on their stroke. Rectangles are recoloured only where they
+        ' Lines get the hover brush on their stroke and the menu triangle on its fill. Rectangles are recoloured only where they
         ' already have a Fill or a stroke width, so the hollow maximize outline stays hollow.
         For Each Figura As UIElement In grdContenedorIcono.Children
             If TypeOf Figura Is Line Then
                 DirectCast(Figura, Line).Stroke = PincelIconoActivo
             End If
+            If TypeOf Figura Is Polygon Then DirectCast(Figura, Polygon).Fill = PincelIconoActivo
             If TypeOf Figura Is Rectangle Then
                 If Not IsNothing(DirectCast(Figura, Rectangle).Fill) Then
                     DirectCast(Figura, Rectangle).Fill = PincelIconoActivo
@@ -302,6 +303,7 @@ Public Class BotonTitulo
         ' Mirror of the hover handler, restoring the resting brushes on the same shapes.
         For Each Figura As UIElement In grdContenedorIcono.Children
             If TypeOf Figura Is Line Then DirectCast(Figura, Line).Stroke = PincelIconoReposo
+            If TypeOf Figura Is Polygon Then DirectCast(Figura, Polygon).Fill = PincelIconoReposo
             If TypeOf Figura Is Rectangle Then
                 If Not IsNothing(DirectCast(Figura, Rectangle).Fill) Then DirectCast(Figura, Rectangle).Fill = PincelIconoReposo
                 If DirectCast(Figura, Rectangle).StrokeThickness > 0 Then DirectCast(Figura, Rectangle).Stroke = PincelIconoReposo

@@ -58,6 +58,7 @@ Public Class rtAppObjectbk
 
     Sub New(ByVal sTabla As String, ByVal aFiltros() As String, ByVal appAplicacion As rtApplication)
         Try
+            Aplicacion = appAplicacion
             TablaBase = New TablaBase(sTabla, True)
             CargarRegistro(aFiltros)
         Catch ex As Exception

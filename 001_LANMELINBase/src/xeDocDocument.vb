@@ -1286,9 +1286,8 @@ Public Class xeDocDocument
       If DocumentID = 0 Then
         If IsNothing(Documentos) Then Documentos = New List(Of xeDocDocument)
         ' An unsaved document joins the shared list before Guardar assigns its ID, so after the
-        ' save DocumentoID can find it under the new ID. Each call made while DocumentID is still
-        ' 0 adds it again.
-        Documentos.Add(Me)
+        ' save DocumentoID can find it under the new ID. A retry does not add it twice.
+        If Not Documentos.Contains(Me) Then Documentos.Add(Me)
       End If
       'Recalcular partidas
       Recalcular()
@@ -1303,6 +1302,8 @@ Public Class xeDocDocument
       ' of an ID.
       Return DocumentID
     Catch ex As Exception
+      ' A document that got no ID leaves the shared list, as a failed load does.
+      If DocumentID = 0 AndAlso Documentos IsNot Nothing Then Documentos.Remove(Me)
       Return Excepciones.ProcesarExcepcion(ex, "xeDocDocument.GuardarDocumento", False, Nothing, False)
     End Try
   End Function
