@@ -280,8 +280,9 @@ Public Class BotonTitulo
 #End Region
 
     Private Sub Button_MouseEnter(sender As Object, e As Input.MouseEventArgs)
-        ' Lines get the hover brush on their stroke and the menu triangle on its fill. Rectangles are recoloured only where they
-        ' already have a Fill or a stroke width, so the hollow maximize outline stays hollow.
+        ' Lines get the hover brush on their stroke and the menu triangle on its fill. Rectangles
+        ' are recoloured only where they already have a Fill or a stroke width, so the hollow
+        ' maximize outline stays hollow.
         For Each Figura As UIElement In grdContenedorIcono.Children
             If TypeOf Figura Is Line Then
                 DirectCast(Figura, Line).Stroke = PincelIconoActivo
