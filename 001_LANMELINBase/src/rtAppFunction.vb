@@ -101,10 +101,10 @@ Public Class rtAppFunction
     ''' </summary>
     Sub New()
         MyBase.New()
-        d_EventFunctionID = 1
+        d_EventFunctionID = EventFunction.OnAccept
         d_ExecutionOrder = 0
         d_FunctionName = "NuevaFuncion"
-        d_CommandTypeID = 1
+        d_CommandTypeID = CommandType.StoredProcedure
         _Estado = EstadoEjecucion.EnEspera
     End Sub
 
@@ -208,9 +208,8 @@ Public Class rtAppFunction
             Next
 
             Select Case CommandTypeID
-                ' 1 is CommandType.StoredProcedure. The row's values are passed positionally to
-                ' Comando.
-                Case 1
+                ' The row's values are passed positionally to Comando.
+                Case CommandType.StoredProcedure
                     ConexionActual.Comando(Command, Registros, System.Data.CommandType.StoredProcedure).ExecuteNonQuery()
                 Case CommandType.SQL
                     ' The row's values go to the text as @1...@n, in the same order; the scalar
@@ -236,8 +235,7 @@ Public Class rtAppFunction
 
             Resultado = "Ejecución Correcta"
 
-            ' 2 is EstadoEjecucion.Correcto.
-            Estado = 2
+            Estado = EstadoEjecucion.Correcto
         Catch ex As Exception
             ' Errors are not rethrown. Callers learn of failure only through Estado and Resultado.
             Dim Excepcion As rtExcepcion = ProcesarExcepcion(ex, "rtAppFunction.EjecutarFuncion", False, Nothing, True)

@@ -374,23 +374,21 @@ Public Class rtApplication
                     tabVal = pjTableData.ObtenerTablaIn(Replace(ObjetoClsMain.AllIDs, " ", ""))
                 End If
                 For Each dRow As DataRow In tabVal.Rows
-                    ListaParams = Nothing
                     ListaParams = New List(Of String)
 
-                    Dim dRowVal As DataRow = dRow
                     ' A source without the primary key column gets -1, and the same holds for a
                     ' missing AppUseItemID column, so the positions still line up.
                     If tabVal.Columns.Contains(pjTableData.PrimaryKey) Then
-                        ListaParams.Add(CStr(dRowVal(pjTableData.PrimaryKey)))
+                        ListaParams.Add(CStr(dRow(pjTableData.PrimaryKey)))
                     Else
-                        ListaParams.Add(CStr(-1))
+                        ListaParams.Add("-1")
                     End If
 
                     If ObtenerParametroValor("AppUseItemID") <> "" Then
                         If tabVal.Columns.Contains(ObtenerParametroValor("AppUseItemID")) Then
-                            ListaParams.Add(CStr(dRowVal(ObtenerParametroValor("AppUseItemID"))))
+                            ListaParams.Add(CStr(dRow(ObtenerParametroValor("AppUseItemID"))))
                         Else
-                            ListaParams.Add(CStr(-1))
+                            ListaParams.Add("-1")
                         End If
                     End If
                     If LogicoValido(ObtenerParametroValor("AppThrowUserID")) Then
@@ -404,7 +402,7 @@ Public Class rtApplication
                     End If
                     If LogicoValido(ObtenerParametroValor("AppThrowDepotID")) Then
                         ' DepotID is always sent as 0.
-                        ListaParams.Add(CStr(0))
+                        ListaParams.Add("0")
                     End If
 
                     For Each pjControl As rtAppControl In Controles
@@ -433,8 +431,6 @@ Public Class rtApplication
                         End If
                     Next
 
-                    dRowVal = Nothing
-
                     ' Rows.Add with more values than columns throws ArgumentException. With fewer
                     ' values, the trailing columns get their defaults, so an order mismatch shifts
                     ' values into the wrong columns without any error.
@@ -449,7 +445,7 @@ Public Class rtApplication
                     If ObtenerParametroValor("AppUseItemID") <> "" Then
                         ' Without a source there is no item, so ItemID is -1 and every control and
                         ' function column starts empty.
-                        ListaParams.Add(CStr(-1))
+                        ListaParams.Add("-1")
                     End If
                     If LogicoValido(ObtenerParametroValor("AppThrowUserID")) Then
                         ListaParams.Add(CStr(xeClsMain.IDUsuario))
@@ -461,7 +457,7 @@ Public Class rtApplication
                         ListaParams.Add(CStr(xeClsMain.IDEmpresa))
                     End If
                     If LogicoValido(ObtenerParametroValor("AppThrowDepotID")) Then
-                        ListaParams.Add(CStr(0))
+                        ListaParams.Add("0")
                     End If
 
                     For Each pjControl As rtAppControl In Controles
@@ -485,9 +481,9 @@ Public Class rtApplication
                 ListaParams = New List(Of String)
 
                 ' -1 marks the single row used when no IDs are selected.
-                ListaParams.Add(CStr(-1))
+                ListaParams.Add("-1")
                 If ObtenerParametroValor("AppUseItemID") <> "" Then
-                    ListaParams.Add(CStr(-1))
+                    ListaParams.Add("-1")
                 End If
                 If LogicoValido(ObtenerParametroValor("AppThrowUserID")) Then
                     ListaParams.Add(CStr(xeClsMain.IDUsuario))
@@ -499,7 +495,7 @@ Public Class rtApplication
                     ListaParams.Add(CStr(xeClsMain.IDEmpresa))
                 End If
                 If LogicoValido(ObtenerParametroValor("AppThrowDepotID")) Then
-                    ListaParams.Add(CStr(0))
+                    ListaParams.Add("0")
                 End If
 
                 For Each pjControl As rtAppControl In Controles

@@ -197,8 +197,8 @@ Namespace NucleoLANMELIN
                     If xeClsMain.IDModulo < 1 Then
                         Throw New Exception("Debe establecer el ModuleID de la aplicación desde los parametros.")
                     End If
-                    Dim tblSucursalAFTX As LANMELIN.Base.NucleoBaseDatos.TablaBase
-                    tblSucursalAFTX = LANMELIN.Base.NucleoBaseDatos.TablaBase.s("engModuleParameter")
+                    Dim tModuleParameter As LANMELIN.Base.NucleoBaseDatos.TablaBase
+                    tModuleParameter = LANMELIN.Base.NucleoBaseDatos.TablaBase.s("engModuleParameter")
                     Dim aCondiciones() As String = New String() {LANMELIN.Base.NucleoBaseDatos.GeneradorSQL.InCondicion("ModuleID", CStr(xeClsMain.IDModulo), "", "="), _
                         LANMELIN.Base.NucleoBaseDatos.GeneradorSQL.InCondicion("ParameterKey", "AF" & oAC.ControlCaption, "'", "=")}
                     Dim aSentencias() As String = New String() {LANMELIN.Base.NucleoBaseDatos.GeneradorSQL.InSentencia("ModuleID", CStr(xeClsMain.IDModulo), ""), _
@@ -206,10 +206,10 @@ Namespace NucleoLANMELIN
                         LANMELIN.Base.NucleoBaseDatos.GeneradorSQL.InSentencia("ParameterKey", "AF" & oAC.ControlCaption, "'"), _
                         LANMELIN.Base.NucleoBaseDatos.GeneradorSQL.InSentencia("ParameterCaption", oAC.ControlCaption, "'"), _
                         LANMELIN.Base.NucleoBaseDatos.GeneradorSQL.InSentencia("Value", oAC.Valor, "'")}
-                    If tblSucursalAFTX.CrearVista(aCondiciones, "AND").Tabla.Rows.Count > 0 Then
-                        tblSucursalAFTX.Actualizar(aSentencias, aCondiciones, "AND")
+                    If tModuleParameter.CrearVista(aCondiciones, "AND").Tabla.Rows.Count > 0 Then
+                        tModuleParameter.Actualizar(aSentencias, aCondiciones, "AND")
                     Else
-                        tblSucursalAFTX.Agregar(aSentencias)
+                        tModuleParameter.Agregar(aSentencias)
                     End If
                 Next
                 Return True
@@ -448,15 +448,15 @@ Namespace NucleoLANMELIN
                     aMovimientoi.Add(LANMELIN.Base.NucleoBaseDatos.GeneradorSQL.InSentencia("DocumentID", CStr(Val(drPartida.Item("DocumentID").ToString)), ""))
                     aMovimientoi.Add(LANMELIN.Base.NucleoBaseDatos.GeneradorSQL.InSentencia("DocumentItemID", CStr(Val(drPartida.Item("DocumentItemID").ToString)), ""))
                     aMovimientoi.Add(LANMELIN.Base.NucleoBaseDatos.GeneradorSQL.InSentencia("AmountPrice", CStr(Val(drPartida.Item("UnitPrice").ToString)), ""))
-                    aMovimientoi.Add(LANMELIN.Base.NucleoBaseDatos.GeneradorSQL.InSentencia("Cancelled", CStr(0), ""))
+                    aMovimientoi.Add(LANMELIN.Base.NucleoBaseDatos.GeneradorSQL.InSentencia("Cancelled", "0", ""))
                     'Registramos el ProductImportID 
                     aMovimientoi.Add(LANMELIN.Base.NucleoBaseDatos.GeneradorSQL.InSentencia("ProductImportID", CStr(Val(drPartida.Item("ProductImportID").ToString)), ""))
 
                     ' DepotValue, DepotValueAverage and QuantityImport always start at 0 here.
-                    aMovimientoi.Add(LANMELIN.Base.NucleoBaseDatos.GeneradorSQL.InSentencia("DepotValue", CStr(0), ""))
-                    aMovimientoi.Add(LANMELIN.Base.NucleoBaseDatos.GeneradorSQL.InSentencia("DepotValueAverage", CStr(0), ""))
+                    aMovimientoi.Add(LANMELIN.Base.NucleoBaseDatos.GeneradorSQL.InSentencia("DepotValue", "0", ""))
+                    aMovimientoi.Add(LANMELIN.Base.NucleoBaseDatos.GeneradorSQL.InSentencia("DepotValueAverage", "0", ""))
 
-                    aMovimientoi.Add(LANMELIN.Base.NucleoBaseDatos.GeneradorSQL.InSentencia("QuantityImport", CStr(0), ""))
+                    aMovimientoi.Add(LANMELIN.Base.NucleoBaseDatos.GeneradorSQL.InSentencia("QuantityImport", "0", ""))
 
 
                     tKardex.Agregar(aMovimientoi.ToArray)
