@@ -53,7 +53,7 @@ Partial Public Class ucControl
                 Case 1 : Return (txtTexto.Text)
                 Case 2 : Return (cmbLista.Text)
                 Case 3 : Return (If(IsNothing(dtpFecha.SelectedDate), Now().ToString, dtpFecha.SelectedDate.Value))
-                Case 4 : Return (If(chkLogico.IsChecked, CInt(1), 0))
+                Case 4 : Return (If(chkLogico.IsChecked, 1, 0))
                 Case Else : Return Nothing
             End Select
         End Get

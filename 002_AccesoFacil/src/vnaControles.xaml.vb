@@ -86,7 +86,7 @@ Public Class vnaControles
     ''' PreviewExecuted runs before the grid removes the rows, so SelectedItems still holds the rows
     ''' being deleted.
     ''' </summary>
-    Private Sub DriversDataGrid_PreviewDeleteCommandHandler(ByVal sender As Object, ByVal e As System.Windows.Input.ExecutedRoutedEventArgs)
+    Private Sub DataGrid_PreviewDeleteCommandHandler(ByVal sender As Object, ByVal e As System.Windows.Input.ExecutedRoutedEventArgs)
         If UCase(TryCast(e.Command, RoutedCommand).Name) = "DELETE" Then
             For Each itm As rtAppControl In dgControles.SelectedItems
                 ' Only rows with ControlID above zero are queued for removal; rows added in this

@@ -62,7 +62,7 @@ Public Class vnaDatos
     ''' The preview handler runs before the DataGrid removes the rows, so SelectedItems still holds
     ''' them. Rows with DataID of zero or less leave the grid without being queued for deletion.
     ''' </summary>
-    Private Sub DriversDataGrid_PreviewDeleteCommandHandler(sender As Object, e As System.Windows.Input.ExecutedRoutedEventArgs)
+    Private Sub DataGrid_PreviewDeleteCommandHandler(sender As Object, e As System.Windows.Input.ExecutedRoutedEventArgs)
         Dim command As System.Windows.Input.RoutedCommand = TryCast(e.Command, System.Windows.Input.RoutedCommand)
         If Not UCase(command.Name) = "DELETE" Then
             Return

@@ -74,7 +74,7 @@ Public Class vnaFunciones
     ''' PreviewExecuted fires before the grid removes the rows, so SelectedItems still holds the
     ''' rows about to be deleted.
     ''' </summary>
-    Private Sub DriversDataGrid_PreviewDeleteCommandHandler(ByVal sender As Object, ByVal e As System.Windows.Input.ExecutedRoutedEventArgs)
+    Private Sub DataGrid_PreviewDeleteCommandHandler(ByVal sender As Object, ByVal e As System.Windows.Input.ExecutedRoutedEventArgs)
 
         'Tomamos el comando
         Dim oC As RoutedCommand = TryCast(e.Command, RoutedCommand)

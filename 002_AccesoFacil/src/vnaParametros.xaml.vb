@@ -77,7 +77,7 @@ Public Class vnaParametros
     ''' <summary>
     ''' PreviewExecuted fires for every command on the grid; only the Delete command is acted on.
     ''' </summary>
-    Private Sub DriversDataGrid_PreviewDeleteCommandHandler(sender As Object, e As System.Windows.Input.ExecutedRoutedEventArgs)
+    Private Sub DataGrid_PreviewDeleteCommandHandler(sender As Object, e As System.Windows.Input.ExecutedRoutedEventArgs)
         If UCase(TryCast(e.Command, System.Windows.Input.RoutedCommand).Name) = "DELETE" Then
             ' Runs before the grid removes the rows, so the selected items are still available to
             ' record for deletion.
